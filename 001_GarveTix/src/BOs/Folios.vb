@@ -1,0 +1,242 @@
+Imports System.Text
+
+
+Imports System.Security.Cryptography
+
+Namespace BOs
+
+    ''' <summary>
+    ''' Folios
+    ''' </summary>
+    Public Class Folios
+        ''' <summary>
+        ''' Base64 text of the IV and key for the stored stamping password. A password written with
+        ''' one pair is only decrypted to its original text with the same pair, so changing them
+        ''' affects every value already stored.
+        ''' </summary>
+        Private pcIV As String = "YOUR_AES_IV_BASE64"
+        Private pcKey As String = "YOUR_AES_KEY_BASE64"
+        ''' <summary>
+        ''' A folio range for a series. The key is EmpresaID, Serie and FolioInicial, so one series
+        ''' may hold several ranges that differ by starting folio.
+        ''' </summary>
+        Private pnEmpresaID As Integer = 0
+        Private pcSerie As String = ""
+        Private pnFolioInicial As Decimal = 0
+        Private pnFolioFinal As Decimal = 0
+        Private pnNumeroAprobacion As Decimal = 0
+        Private pnAnoAprobacion As Short = 0
+        Private pnFolioSiguiente As Decimal = 0
+        Private pnPlantillaCLID As Integer = 0
+        Private pnModalidadComprobante As Byte = 0 '0 factura, 1 remision, 2 remision con precio
+        Private pnTimbradoProvID As Integer = 0
+        Private pcTimbradoUsuario As String = ""
+        Private pcTimbradoContrasena As String = ""
+        Private pnTimbradoTestMode As Byte = 0
+        Private pnStatus As Byte = 0
+
+        Public Overridable Property EmpresaID() As Integer
+            Get
+                Return pnEmpresaID
+            End Get
+            Set(ByVal Value As Integer)
+                pnEmpresaID = Value
+            End Set
+        End Property
+
+        Public Overridable Property Serie() As String
+            Get
+                Return pcSerie
+            End Get
+            Set(ByVal Value As String)
+                pcSerie = Value
+            End Set
+        End Property
+
+        Public Overridable Property FolioInicial() As Decimal
+            Get
+                Return pnFolioInicial
+            End Get
+            Set(ByVal Value As Decimal)
+                pnFolioInicial = Value
+            End Set
+        End Property
+
+        Public Overridable Property FolioFinal() As Decimal
+            Get
+                Return pnFolioFinal
+            End Get
+            Set(ByVal Value As Decimal)
+                pnFolioFinal = Value
+            End Set
+        End Property
+
+        Public Overridable Property NumeroAprobacion() As Decimal
+            Get
+                Return pnNumeroAprobacion
+            End Get
+            Set(ByVal Value As Decimal)
+                pnNumeroAprobacion = Value
+            End Set
+        End Property
+
+        Public Overridable Property AnoAprobacion() As Short
+            Get
+                Return pnAnoAprobacion
+            End Get
+            Set(ByVal Value As Short)
+                pnAnoAprobacion = Value
+            End Set
+        End Property
+
+        Public Overridable Property SiguienteFolio() As Decimal
+            Get
+                Return pnFolioSiguiente
+            End Get
+            Set(ByVal Value As Decimal)
+                pnFolioSiguiente = Value
+            End Set
+        End Property
+
+        Public Overridable Property PlantillaCLID() As Integer
+            Get
+                Return pnPlantillaCLID
+            End Get
+            Set(ByVal Value As Integer)
+                pnPlantillaCLID = Value
+            End Set
+        End Property
+
+        Public Overridable Property ModalidadComprobante() As Byte
+            Get
+                Return pnModalidadComprobante
+            End Get
+            Set(ByVal Value As Byte)
+                pnModalidadComprobante = Value
+            End Set
+        End Property
+
+        Public Overridable Property TimbradoProvID() As Integer
+            Get
+                Return pnTimbradoProvID
+            End Get
+            Set(ByVal Value As Integer)
+                pnTimbradoProvID = Value
+            End Set
+        End Property
+
+        Public Overridable Property TimbradoUsuario() As String
+            Get
+                Return pcTimbradoUsuario
+            End Get
+            Set(ByVal Value As String)
+                pcTimbradoUsuario = Value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Holds the stored form, which is Base64 of the encrypted bytes. Read or write the clear
+        ''' password through getTimbradoContrasena and setTimbradoContrasena.
+        ''' </summary>
+        Public Overridable Property TimbradoContrasena() As String
+            Get
+                Return pcTimbradoContrasena
+            End Get
+            Set(ByVal Value As String)
+                pcTimbradoContrasena = Value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Reverses setTimbradoContrasena: decode the Base64, decrypt with the IV and key, then
+        ''' decode the bytes as UTF-8.
+        ''' </summary>
+        Public Overridable Function getTimbradoContrasena() As String
+            Dim lcClearText As String
+
+            Try
+                '-----------------------------------------------------------------
+                'Desencriptar
+                Dim lnAes As Encoding
+                lnAes = System.Text.Encoding.UTF8
+
+                ' A Nothing value here raises ArgumentNullException, and non-Base64 text raises
+                ' FormatException. Both land in the handlers below, as does an IV or key that is
+                ' not valid Base64.
+                Dim lnEncrypted As Byte() = Convert.FromBase64String(pcTimbradoContrasena) 'Lo que viene en la cadena
+                Dim lnClearText As Byte() = Nothing
+
+                '------------------------------------------------------------------
+                lnClearText = myUtil.Desencripta(lnEncrypted, Convert.FromBase64String(pcIV), Convert.FromBase64String(pcKey))
+
+                lcClearText = lnAes.GetString(lnClearText)
+                '------------------------------------------------------------------
+            Catch ex As System.FormatException
+                ' Returns a random number as text, such as "0.705547500". Rnd gives a value from 0
+                ' up to 1, formatted here with nine decimals. Other exception types are not caught
+                ' and reach the caller.
+                lcClearText = String.Format("{0:#########0.000000000}", Rnd())
+            Catch ex As System.ArgumentNullException
+                lcClearText = String.Format("{0:#########0.000000000}", Rnd())
+            End Try
+
+            Return lcClearText
+        End Function
+
+        ''' <summary>
+        ''' Stores the password by taking its UTF-8 bytes, encrypting them with the IV and key, and
+        ''' encoding the result as Base64. A Nothing argument makes Encoding.GetBytes throw
+        ''' ArgumentNullException, which is not caught.
+        ''' </summary>
+        Public Overridable Sub setTimbradoContrasena(ByVal tcTexto As String)
+            Dim laBuffer As Byte()
+            laBuffer = System.Text.Encoding.UTF8.GetBytes(tcTexto)
+            '------------------------------------------------------------------
+            TimbradoContrasena = Convert.ToBase64String(myUtil.Encripta(laBuffer, Convert.FromBase64String(pcIV), Convert.FromBase64String(pcKey)))
+        End Sub
+
+        Public Overridable Property TimbradoTestMode() As Byte
+            Get
+                Return pnTimbradoTestMode
+            End Get
+            Set(ByVal Value As Byte)
+                pnTimbradoTestMode = Value
+            End Set
+        End Property
+
+        Public Overridable Property nStatus() As Byte
+            Get
+                Return pnStatus
+            End Get
+            Set(ByVal Value As Byte)
+                pnStatus = Value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Only EmpresaID, Serie and FolioInicial decide equality. FolioFinal, SiguienteFolio and
+        ''' the credentials can change without affecting it.
+        ''' </summary>
+        Public Overrides Function Equals(ByVal obj As Object) As Boolean
+            If Me Is obj Then
+                Return True
+            End If
+            If obj Is Nothing OrElse Not obj.GetType Is Me.GetType Then
+                Return False
+            End If
+
+            Dim other As Folios = CType(obj, Folios)
+            Return (Not other Is Nothing) AndAlso (Me.EmpresaID = other.EmpresaID AndAlso (Me.Serie = other.Serie AndAlso (Me.FolioInicial = other.FolioInicial)))
+        End Function
+
+        Public Overrides Function GetHashCode() As Integer
+            Dim result As Integer
+            ' Example: company 1, series "A" and starting folio 1 hash the text "Folios|1|A|1".
+            result = ("Folios|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolioInicial).GetHashCode
+            Return result
+        End Function
+
+
+    End Class
+
+End Namespace
