@@ -3,7 +3,7 @@ Namespace BOs
     ''' One stamping attempt for a company, series and folio. Members are Overridable so NHibernate
     ''' can build proxies of the class.
     ''' </summary>
-    Public Class LogTimbrado
+    Partial Public Class LogTimbrado
 
 #Region "Enumerations"
 
@@ -39,49 +39,6 @@ Namespace BOs
             End Get
             Set(ByVal Value As Integer)
                 _Empresa = Value
-            End Set
-        End Property
-
-        Private _Serie As String
-        Public Overridable Property Serie() As String
-            Get
-                Return _Serie
-            End Get
-            Set(ByVal Value As String)
-                _Serie = Value
-            End Set
-        End Property
-
-        ''' <summary>
-        ''' Decimal, to match the SetDecimal binding used by the folio lookups.
-        ''' </summary>
-        Private _Folio As Decimal
-        Public Overridable Property Folio() As Decimal
-            Get
-                Return _Folio
-            End Get
-            Set(ByVal Value As Decimal)
-                _Folio = Value
-            End Set
-        End Property
-
-        Private _FechaHora As DateTime
-        Public Overridable Property FechaHora() As DateTime
-            Get
-                Return _FechaHora
-            End Get
-            Set(ByVal Value As DateTime)
-                _FechaHora = Value
-            End Set
-        End Property
-
-        Private _TipoResultado As eTipoResultado
-        Public Overridable Property TipoResultado() As eTipoResultado
-            Get
-                Return _TipoResultado
-            End Get
-            Set(ByVal Value As eTipoResultado)
-                _TipoResultado = Value
             End Set
         End Property
 

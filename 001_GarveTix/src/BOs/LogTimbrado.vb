@@ -4,7 +4,7 @@ Namespace BOs
     ''' A log entry identified by LogId alone. EmpresaID, Serie, Folio and the other fields do not
     ''' affect Equals or GetHashCode.
     ''' </summary>
-    Public Class LogTimbrado
+    Partial Public Class LogTimbrado
 
         Private pnLogId As Integer = 0
         Private pnEmpresaID As Integer = 0

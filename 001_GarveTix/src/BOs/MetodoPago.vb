@@ -3,7 +3,7 @@ Namespace BOs
     ''' <summary>
     ''' Identity is EmpresaID plus MetodoID; Nombre is data only.
     ''' </summary>
-    Public Class MetodoPago
+    Partial Public Class MetodoPago
 
         Private pnEmpresaID As Integer = 0
         Private pnMetodoID As Integer = 0

@@ -3,7 +3,7 @@ Namespace BOs
     ''' Invoice template header, keyed by company, branch and folio as PFactura_DAL.GetById shows.
     ''' Members are Overridable so NHibernate can proxy the class.
     ''' </summary>
-    Public Class PFactura
+    Partial Public Class PFactura
 
 #Region "Methods"
 
@@ -39,19 +39,6 @@ Namespace BOs
         End Property
 
         ''' <summary>
-        ''' Decimal, to match the SetDecimal binding and Max(Folio) in PFactura_DAL.GetLastFolio.
-        ''' </summary>
-        Private _Folio As Decimal
-        Public Overridable Property Folio() As Decimal
-            Get
-                Return _Folio
-            End Get
-            Set(ByVal Value As Decimal)
-                _Folio = Value
-            End Set
-        End Property
-
-        ''' <summary>
         ''' Nullable, so an unset creation date stays Nothing instead of DateTime.MinValue.
         ''' </summary>
         Private _FechaAlta As Nullable(Of DateTime)
@@ -81,20 +68,6 @@ Namespace BOs
             End Get
             Set(ByVal Value As Integer)
                 _Usuario = Value
-            End Set
-        End Property
-
-        ''' <summary>
-        ''' PFactura_DAL.GetByNombrePlantilla reads this with UniqueResult, so the name is expected
-        ''' to be unique within a company and branch.
-        ''' </summary>
-        Private _Nombre As String
-        Public Overridable Property Nombre() As String
-            Get
-                Return _Nombre
-            End Get
-            Set(ByVal Value As String)
-                _Nombre = Value
             End Set
         End Property
 
@@ -135,16 +108,6 @@ Namespace BOs
             End Get
             Set(ByVal Value As Nullable(Of DateTime))
                 _FechaEmision = Value
-            End Set
-        End Property
-
-        Private _FormaPago As String
-        Public Overridable Property FormaPago() As String
-            Get
-                Return _FormaPago
-            End Get
-            Set(ByVal Value As String)
-                _FormaPago = Value
             End Set
         End Property
 
@@ -242,29 +205,6 @@ Namespace BOs
             End Set
         End Property
 
-        Private _Moneda As String
-        Public Overridable Property Moneda() As String
-            Get
-                Return _Moneda
-            End Get
-            Set(ByVal Value As String)
-                _Moneda = Value
-            End Set
-        End Property
-
-        ''' <summary>
-        ''' Exchange rate as Double. A new instance has 0 until it is assigned.
-        ''' </summary>
-        Private _TipoCambio As Double
-        Public Overridable Property TipoCambio() As Double
-            Get
-                Return _TipoCambio
-            End Get
-            Set(ByVal Value As Double)
-                _TipoCambio = Value
-            End Set
-        End Property
-
         Private _NumCtaPago As String
         Public Overridable Property NumCtaPago() As String
             Get
@@ -347,26 +287,6 @@ Namespace BOs
             End Get
             Set(ByVal Value As Double)
                 _ImpTotalD2 = Value
-            End Set
-        End Property
-
-        Private _SubTotal As Double
-        Public Overridable Property SubTotal() As Double
-            Get
-                Return _SubTotal
-            End Get
-            Set(ByVal Value As Double)
-                _SubTotal = Value
-            End Set
-        End Property
-
-        Private _Descuento As Double
-        Public Overridable Property Descuento() As Double
-            Get
-                Return _Descuento
-            End Get
-            Set(ByVal Value As Double)
-                _Descuento = Value
             End Set
         End Property
 

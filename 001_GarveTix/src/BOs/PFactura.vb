@@ -1,7 +1,7 @@
 Namespace BOs
 
     ''' <summary> Descripción de las comprobantes fiscales </summary>
-    Public Class PFactura
+    Partial Public Class PFactura
 
         ''' <summary>
         ''' An invoice header keyed by EmpresaID, SucursalID and Folio; PFacturaDet lines repeat

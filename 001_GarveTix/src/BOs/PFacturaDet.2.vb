@@ -3,7 +3,7 @@ Namespace BOs
     ''' One line of a template, keyed by company, branch, folio and Renglon as in
     ''' PFacturaDet_DAL.GetById. Overridable members let NHibernate proxy it.
     ''' </summary>
-    Public Class PFacturaDet
+    Partial Public Class PFacturaDet
 
 #Region "Methods"
 
@@ -38,30 +38,6 @@ Namespace BOs
             End Set
         End Property
 
-        Private _Folio As Decimal
-        Public Overridable Property Folio() As Decimal
-            Get
-                Return _Folio
-            End Get
-            Set(ByVal Value As Decimal)
-                _Folio = Value
-            End Set
-        End Property
-
-        ''' <summary>
-        ''' Line number within the folio. GetByPFactura orders by it, and the part and customs
-        ''' tables join on it.
-        ''' </summary>
-        Private _Renglon As Integer
-        Public Overridable Property Renglon() As Integer
-            Get
-                Return _Renglon
-            End Get
-            Set(ByVal Value As Integer)
-                _Renglon = Value
-            End Set
-        End Property
-
         ''' <summary>
         ''' CotieneDetalles joins parts and customs rows on Serie as well as folio, company and
         ''' line. A row with a different series is not counted.
@@ -93,30 +69,6 @@ Namespace BOs
             End Get
             Set(ByVal Value As Integer)
                 _Usuario = Value
-            End Set
-        End Property
-
-        ''' <summary>
-        ''' GetByProducto reads this with UniqueResult, so a folio is expected to hold each product
-        ''' on at most one line.
-        ''' </summary>
-        Private _ProductoId As String
-        Public Overridable Property ProductoId() As String
-            Get
-                Return _ProductoId
-            End Get
-            Set(ByVal Value As String)
-                _ProductoId = Value
-            End Set
-        End Property
-
-        Private _Cantidad As Double
-        Public Overridable Property Cantidad() As Double
-            Get
-                Return _Cantidad
-            End Get
-            Set(ByVal Value As Double)
-                _Cantidad = Value
             End Set
         End Property
 
@@ -181,30 +133,6 @@ Namespace BOs
             End Get
             Set(ByVal Value As Double)
                 _Precio = Value
-            End Set
-        End Property
-
-        ''' <summary>
-        ''' Importe, TasaIva, IvaTotal and CostoTot are stored values. None of them is computed from
-        ''' Cantidad or Precio here.
-        ''' </summary>
-        Private _Importe As Double
-        Public Overridable Property Importe() As Double
-            Get
-                Return _Importe
-            End Get
-            Set(ByVal Value As Double)
-                _Importe = Value
-            End Set
-        End Property
-
-        Private _TasaIva As Double
-        Public Overridable Property TasaIva() As Double
-            Get
-                Return _TasaIva
-            End Get
-            Set(ByVal Value As Double)
-                _TasaIva = Value
             End Set
         End Property
 

@@ -1,7 +1,7 @@
 Namespace BOs
 
     ''' <summary> Descripción de los renglones en las comprobantes fiscales </summary>
-    Public Class PFacturaDet
+    Partial Public Class PFacturaDet
 
         ''' <summary>
         ''' An invoice line keyed by EmpresaID, SucursalID, Folio and Renglon. The first three are

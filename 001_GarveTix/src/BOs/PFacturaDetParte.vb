@@ -1,7 +1,7 @@
 Namespace BOs
 
     ''' <summary> Descripción de partes por renglón en la comprobante fiscal </summary>
-    Public Class PFacturaDetParte
+    Partial Public Class PFacturaDetParte
 
         ''' <summary>
         ''' A part within an invoice line. The first four key fields are the PFacturaDet key, and

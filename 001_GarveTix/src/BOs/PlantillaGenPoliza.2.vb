@@ -3,7 +3,7 @@ Namespace BOs
     ''' Accounting-entry template, keyed by EmpresaID and PlantillaGenPolizaID as
     ''' PlantillaGenPoliza_DAL.GetById uses them. Overridable for NHibernate proxies.
     ''' </summary>
-    Public Class PlantillaGenPoliza
+    Partial Public Class PlantillaGenPoliza
 
 #Region "Methods"
 
@@ -17,43 +17,6 @@ Namespace BOs
 #End Region
 
 #Region "Properties"
-
-        Private _EmpresaID As Integer
-        Public Overridable Property EmpresaID() As Integer
-            Get
-                Return _EmpresaID
-            End Get
-            Set(ByVal Value As Integer)
-                _EmpresaID = Value
-            End Set
-        End Property
-
-        ''' <summary>
-        ''' Not generated here. PlantillaGenPoliza_DAL.GetLastID gives the current highest value per
-        ''' company.
-        ''' </summary>
-        Private _PlantillaGenPolizaID As Integer
-        Public Overridable Property PlantillaGenPolizaID() As Integer
-            Get
-                Return _PlantillaGenPolizaID
-            End Get
-            Set(ByVal Value As Integer)
-                _PlantillaGenPolizaID = Value
-            End Set
-        End Property
-
-        ''' <summary>
-        ''' GetByDescriptionPartial searches this field with a LIKE pattern.
-        ''' </summary>
-        Private _Nombre As String
-        Public Overridable Property Nombre() As String
-            Get
-                Return _Nombre
-            End Get
-            Set(ByVal Value As String)
-                _Nombre = Value
-            End Set
-        End Property
 
         Private _Poliza As String
         Public Overridable Property Poliza() As String

@@ -3,7 +3,7 @@ Imports System.Collections.Specialized
 Namespace BOs
 
     ''' <summary> Descripción de la plantilla de generación de pólizas </summary>
-    Public Class PlantillaGenPoliza
+    Partial Public Class PlantillaGenPoliza
 
         ''' <summary>
         ''' Identity is EmpresaID plus PlantillaGenPolizaID. Nombre, Contenido and Notas are data

@@ -2,7 +2,7 @@ Namespace BOs
     ''' <summary>
     ''' Template header keyed by EmpresaID and PlantillaID. Overridable so NHibernate can proxy it.
     ''' </summary>
-    Public Class PlantillasCL
+    Partial Public Class PlantillasCL
 
 #Region "Methods"
 
@@ -13,40 +13,6 @@ Namespace BOs
 #End Region
 
 #Region "Properties"
-
-        Private _empresaID As Integer
-        Public Overridable Property EmpresaID() As Integer
-            Get
-                Return _empresaID
-            End Get
-            Set(ByVal value As Integer)
-                _empresaID = value
-            End Set
-        End Property
-
-        ''' <summary>
-        ''' Assigned by the caller. PlantillasCL_DAL.GetLastID reports the current highest value per
-        ''' company.
-        ''' </summary>
-        Private _plantillaID As Integer
-        Public Overridable Property PlantillaID() As Integer
-            Get
-                Return _plantillaID
-            End Get
-            Set(ByVal value As Integer)
-                _plantillaID = value
-            End Set
-        End Property
-
-        Private _nombre As String
-        Public Overridable Property Nombre() As String
-            Get
-                Return _nombre
-            End Get
-            Set(ByVal value As String)
-                _nombre = value
-            End Set
-        End Property
 
         ''' <summary>
         ''' Nullable, so an unset modification date stays Nothing.

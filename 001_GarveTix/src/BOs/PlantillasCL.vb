@@ -4,7 +4,7 @@ Namespace BOs
     ''' A template keyed by EmpresaID and PlantillaID. PlantillasCL_Det rows repeat that key and add
     ''' CampoID.
     ''' </summary>
-    Public Class PlantillasCL
+    Partial Public Class PlantillasCL
 
         Private pnEmpresaID As Integer = 0
         Private pnPlantillaID As Integer = 0
