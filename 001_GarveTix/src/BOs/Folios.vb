@@ -14,8 +14,8 @@ Namespace BOs
         ''' one pair is only decrypted to its original text with the same pair, so changing them
         ''' affects every value already stored.
         ''' </summary>
-        Private pcIV As String = "YOUR_AES_IV_BASE64"
-        Private pcKey As String = "YOUR_AES_KEY_BASE64"
+        Private pcIV As String = "tZEawXfS60Ue9eIPR2AEJQ=="
+        Private pcKey As String = "FN5ckwzig7gzYI2sDAiXyOKcIq06oxqmDi82M/F1+ek="
         ''' <summary>
         ''' A folio range for a series. The key is EmpresaID, Serie and FolioInicial, so one series
         ''' may hold several ranges that differ by starting folio.

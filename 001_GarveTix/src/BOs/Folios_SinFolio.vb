@@ -14,8 +14,8 @@ Namespace BOs
         ''' Same IV and key text as in Folios. A stored password is only decrypted correctly with
         ''' the pair that wrote it, so change both classes together.
         ''' </summary>
-        Private pcIV As String = "YOUR_AES_IV_BASE64"
-        Private pcKey As String = "YOUR_AES_KEY_BASE64"
+        Private pcIV As String = "tZEawXfS60Ue9eIPR2AEJQ=="
+        Private pcKey As String = "FN5ckwzig7gzYI2sDAiXyOKcIq06oxqmDi82M/F1+ek="
         ''' <summary>
         ''' Same layout and key as Folios, without the next-folio counter.
         ''' </summary>

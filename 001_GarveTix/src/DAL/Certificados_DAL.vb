@@ -42,7 +42,7 @@ Public Class Certificados_DAL
     ''' <summary>Regresa el folio mas pequeño; si no hay datos, regresa 0</summary> 
     Public Function GetFirstCertIDByEmpresaID(ByVal tnEmpresaID As Integer) As Integer
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False)
-        Dim loValue As Object = currentSession.CreateQuery("Select Min(f.Folio) from Certificados f Where f.EmpresaID=?").SetInt32(0, tnEmpresaID).UniqueResult()
+        Dim loValue As Object = currentSession.CreateQuery("Select Min(f.CertID) from Certificados f Where f.EmpresaID=?").SetInt32(0, tnEmpresaID).UniqueResult()
         If loValue IsNot Nothing Then
             Return CInt(loValue)
         Else
@@ -64,7 +64,7 @@ Public Class Certificados_DAL
     ''' <summary>Regresa el siguiente ID; si no hay un siguiente, se regresa 0</summary>
     Public Function GetNextCertIDByEmpresaID(ByVal tnEmpresaID As Integer, ByVal tnCertID As Decimal) As Integer
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False)
-        Dim loValue As Object = currentSession.CreateQuery("Select MIN(f.Folio) from Certificados as f Where f.EmpresaID=? and f.CertID>?").SetInt32(0, tnEmpresaID).SetDecimal(1, tnCertID).UniqueResult()
+        Dim loValue As Object = currentSession.CreateQuery("Select MIN(f.CertID) from Certificados as f Where f.EmpresaID=? and f.CertID>?").SetInt32(0, tnEmpresaID).SetDecimal(1, tnCertID).UniqueResult()
         If loValue IsNot Nothing Then
             Return CInt(loValue)
         Else
@@ -75,7 +75,7 @@ Public Class Certificados_DAL
     ''' <summary>Regresa el folio previo; si no hay datos, regresa 0</summary>
     Public Function GetPreviousByEmpresaID(ByVal tnEmpresaID As Integer, ByVal tnCertID As Decimal) As Integer
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False)
-        Dim loValue As Object = currentSession.CreateQuery("Select MAX(f.Folio) from Certificados as f Where f.EmpresaID=? and f.CertID<?").SetInt32(0, tnEmpresaID).SetDecimal(1, tnCertID).UniqueResult()
+        Dim loValue As Object = currentSession.CreateQuery("Select MAX(f.CertID) from Certificados as f Where f.EmpresaID=? and f.CertID<?").SetInt32(0, tnEmpresaID).SetDecimal(1, tnCertID).UniqueResult()
         If loValue IsNot Nothing Then
             Return CInt(loValue)
         Else

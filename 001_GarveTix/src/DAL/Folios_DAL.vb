@@ -315,7 +315,7 @@ Namespace DAL
             Dim lnFolio As Decimal
             Dim loFolios As List(Of Folios)
             Dim lnFolioID As Decimal
-            Dim lnRegistros As IList
+            Dim lnRegistros As Integer
             Dim lcDBServerType As String
             Dim loFechaServer As Object
 
@@ -360,11 +360,10 @@ Namespace DAL
                     ' The database increments its current value, not the value read above, inside
                     ' the same transaction.
                     lnRegistros = session.CreateSQLQuery("Update folios Set SiguienteFolio=SiguienteFolio+1 where EmpresaID=? and Serie=? and FolioInicial=?") _
-                        .AddScalar("Columna", NHibernateUtil.[Int32]) _
                         .SetInt32(0, tnEmpresaID) _
                         .SetString(1, tcSerie) _
                         .SetDecimal(2, lnFolioID) _
-                        .List()
+                        .ExecuteUpdate()
 
                     ' Obtengo el NumeroAprobacion y AnoAprobacion
                     loFolios = session.CreateQuery("from Folios where EmpresaID=? and Serie=? and FolioInicial=?") _
