@@ -84,7 +84,7 @@ Public Class Cliente_DAL
 
     Public Function GetAllByStringWhere(ByVal tcWhere As String) As System.Collections.Generic.IList(Of BOs.Cliente)
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False) 'begin the session on the database
-        Return currentSession.CreateQuery("from Cliente " & tcWhere & " order by Apellido,Nombre limit 0, 100;").List(Of BOs.Cliente)() 'load the list of objects
+        Return currentSession.CreateQuery("from Cliente " & tcWhere & " order by Apellido,Nombre").SetMaxResults(100).List(Of BOs.Cliente)() 'load the list of objects
     End Function
 
     Public Function GetAllByEmpresa(ByVal tnEmpresaID As Integer) As System.Collections.Generic.IList(Of BOs.Cliente)

@@ -34,13 +34,13 @@ Public Class FacturaCL_DAL
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
         ' Native SQL on factura_cl. It removes all custom fields of the invoice, skips session
         ' cascades and always returns True.
-        oSession.CreateSQLQuery("delete from factura_cl where EmpresaID=? and Serie=? and Folio=?").AddScalar("", NHibernate.NHibernateUtil.Int32).SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).UniqueResult()
+        oSession.CreateSQLQuery("delete from factura_cl where EmpresaID=? and Serie=? and Folio=?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).ExecuteUpdate()
         Return True
     End Function
     Public Function DeleteByEmpresa(ByVal tnEmpresaID As Integer) As Boolean
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
         ' Removes the custom fields of every invoice of the company in one statement.
-        oSession.CreateSQLQuery("delete from factura_cl where EmpresaID=?").AddScalar("", NHibernate.NHibernateUtil.Int32).SetInt32(0, tnEmpresaID).UniqueResult()
+        oSession.CreateSQLQuery("delete from factura_cl where EmpresaID=?").SetInt32(0, tnEmpresaID).ExecuteUpdate()
         Return True
     End Function
 End Class

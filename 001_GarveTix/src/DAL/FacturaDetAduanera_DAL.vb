@@ -28,13 +28,13 @@ Public Class FacturaDetAduanera_DAL
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
         ' There is no Renglon filter, so this removes the customs records of every line of the
         ' invoice, not just one line. It uses native SQL and always returns True.
-        Nada = oSession.CreateSQLQuery("Delete from facturadetaduanera Where EmpresaID=? and Serie=? and Folio=?").AddScalar("Cuantos", NHibernate.NHibernateUtil.Int32).SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).UniqueResult()
+        Nada = oSession.CreateSQLQuery("Delete from facturadetaduanera Where EmpresaID=? and Serie=? and Folio=?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).ExecuteUpdate()
         Return True
     End Function
     Public Function DeleteByEmpresa(ByVal tnEmpresaID As Integer) As Boolean
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
         ' Removes the customs records of every invoice of the company.
-        oSession.CreateSQLQuery("delete from facturadetaduanera where EmpresaID=?").AddScalar("", NHibernate.NHibernateUtil.Int32).SetInt32(0, tnEmpresaID).UniqueResult()
+        oSession.CreateSQLQuery("delete from facturadetaduanera where EmpresaID=?").SetInt32(0, tnEmpresaID).ExecuteUpdate()
         Return True
     End Function
 End Class

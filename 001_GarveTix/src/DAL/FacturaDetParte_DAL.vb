@@ -59,11 +59,10 @@ Namespace DAL
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
             loResult = session.CreateSQLQuery("Delete from facturadetparte Where EmpresaID=? and Serie=? and Folio=?") _
-                        .AddScalar("Cuantos", NHibernateUtil.[Int32]) _
                         .SetInt32(0, tnEmpresaID) _
                         .SetString(1, tcSerie) _
                         .SetDecimal(2, tnFolio) _
-                        .UniqueResult()
+                        .ExecuteUpdate()
 
             Return True
         End Function
@@ -78,9 +77,8 @@ Namespace DAL
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
             loResult = session.CreateSQLQuery("delete from facturadetparte where EmpresaID=?") _
-                        .AddScalar("", NHibernateUtil.[Int32]) _
                         .SetInt32(0, tnEmpresaID) _
-                        .UniqueResult()
+                        .ExecuteUpdate()
             Return True
         End Function
 

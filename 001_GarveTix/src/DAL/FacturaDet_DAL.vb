@@ -81,7 +81,7 @@ Public Class FacturaDet_DAL
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
         ' Deletes every line of the invoice with native SQL, outside session cascades. It always
         ' returns True.
-        Nada = oSession.CreateSQLQuery("Delete from facturadet Where EmpresaID=? and Serie=? and Folio=?").AddScalar("Cuantos", NHibernate.NHibernateUtil.Int32).SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).UniqueResult()
+        Nada = oSession.CreateSQLQuery("Delete from facturadet Where EmpresaID=? and Serie=? and Folio=?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).ExecuteUpdate()
         Return True
     End Function
     Public Function GetLastID(ByVal tnFacturaID As Integer) As Integer
@@ -99,7 +99,7 @@ Public Class FacturaDet_DAL
     Public Function DeleteByEmpresa(ByVal tnEmpresaID As Integer) As Boolean
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
         ' Removes the lines of every invoice of the company in one statement.
-        oSession.CreateSQLQuery("delete from facturadet where EmpresaID=?").AddScalar("", NHibernate.NHibernateUtil.Int32).SetInt32(0, tnEmpresaID).UniqueResult()
+        oSession.CreateSQLQuery("delete from facturadet where EmpresaID=?").SetInt32(0, tnEmpresaID).ExecuteUpdate()
         Return True
     End Function
 End Class

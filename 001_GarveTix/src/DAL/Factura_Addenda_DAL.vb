@@ -44,13 +44,12 @@ Public Class Factura_Addenda_DAL
     Public Function DeleteByFacturaID(ByVal tnEmpresaID As Integer, ByVal tcSerie As String, ByVal tnFolio As Decimal) As Boolean
         Dim session As ISession = NHSessionManager.Instance.GetSession
 
-        ' UniqueResult is only what sends the statement; its result is discarded.
+        ' ExecuteUpdate sends the statement; its row count is discarded.
         session.CreateSQLQuery("delete from factura_addenda where EmpresaID=? and Serie=? and Folio=?").
-            AddScalar("", NHibernate.NHibernateUtil.Int32).
             SetInt32(0, tnEmpresaID).
             SetString(1, tcSerie).
             SetDecimal(2, tnFolio).
-            UniqueResult()
+            ExecuteUpdate()
 
         ' This always returns True, whatever number of rows was deleted.
         Return True
@@ -59,9 +58,8 @@ Public Class Factura_Addenda_DAL
         Dim session As ISession = NHSessionManager.Instance.GetSession
 
         session.CreateSQLQuery("delete from factura_addenda where EmpresaID=?").
-            AddScalar("", NHibernate.NHibernateUtil.Int32).
             SetInt32(0, tnEmpresaID).
-            UniqueResult()
+            ExecuteUpdate()
 
         Return True
     End Function

@@ -93,7 +93,7 @@ Public Class Factura_DAL
     ''' </summary>
     Public Function DeleteByEmpresa(ByVal tnEmpresaID As Integer) As Boolean
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
-        oSession.CreateSQLQuery("delete from factura where EmpresaID=?").AddScalar("", NHibernate.NHibernateUtil.Int32).SetInt32(0, tnEmpresaID).UniqueResult()
+        oSession.CreateSQLQuery("delete from factura where EmpresaID=?").SetInt32(0, tnEmpresaID).ExecuteUpdate()
         Return True
     End Function
     ''' <summary>

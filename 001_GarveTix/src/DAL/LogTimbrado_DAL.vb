@@ -30,7 +30,7 @@ Public Class LogTimbrado_DAL
         Dim sesion = NHSessionManager.Instance.GetSession(False)
         Dim categoria As List(Of LogTimbrado)
 
-        categoria = sesion.CreateQuery("from LogTimbrado Where Empresa=? and Serie=? and Folio=? Order By FechaHora").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).List(Of LogTimbrado)()
+        categoria = sesion.CreateQuery("from LogTimbrado Where EmpresaID=? and Serie=? and Folio=? Order By FechaHora").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).List(Of LogTimbrado)()
 
         Return categoria
     End Function
@@ -42,7 +42,7 @@ Public Class LogTimbrado_DAL
         Dim sesion = NHSessionManager.Instance.GetSession(False)
         Dim categoria As List(Of LogTimbrado)
 
-        categoria = sesion.CreateQuery("from LogTimbrado Where Empresa=? and Serie=? and Folio=? and TipoResultado=? Order By FechaHora").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).SetByte(3, tnTipoResultado).List(Of LogTimbrado)()
+        categoria = sesion.CreateQuery("from LogTimbrado Where EmpresaID=? and Serie=? and Folio=? and TipoResultado=? Order By FechaHora").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).SetByte(3, tnTipoResultado).List(Of LogTimbrado)()
 
         Return categoria
     End Function

@@ -32,7 +32,7 @@ Public Class PlantillasCL_DAL
     Public Function DeleteByEmpresa(ByVal tnEmpresaID As Integer) As Boolean
         Dim session = NHSessionManager.Instance.GetSession(False)
 
-        session.CreateSQLQuery("delete from plantillascl where EmpresaID=?").AddScalar("", NHibernate.NHibernateUtil.Int32).SetInt32(0, tnEmpresaID).UniqueResult()
+        session.CreateSQLQuery("delete from plantillascl where EmpresaID=?").SetInt32(0, tnEmpresaID).ExecuteUpdate()
 
         Return True
     End Function

@@ -34,13 +34,13 @@ Public Class PlantillasCL_Det_DAL
 
     Public Function DeleteByPlantillaID(ByVal tnEmpresaID As Integer, ByVal tnPlantillaID As Integer) As Boolean
         Dim session As ISession = NHSessionManager.Instance.GetSession(False)
-        session.CreateSQLQuery("delete from plantillascl_det where EmpresaID=? and PlantillaID=?").AddScalar("", NHibernate.NHibernateUtil.Int32).SetInt32(0, tnEmpresaID).SetInt32(1, tnPlantillaID).UniqueResult()
+        session.CreateSQLQuery("delete from plantillascl_det where EmpresaID=? and PlantillaID=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnPlantillaID).ExecuteUpdate()
         Return True
     End Function
 
     Public Function DeleteByEmpresa(ByVal tnEmpresaID As Integer) As Boolean
         Dim session As ISession = NHSessionManager.Instance.GetSession(False)
-        session.CreateSQLQuery("delete from plantillascl_det where EmpresaID=?").AddScalar("", NHibernate.NHibernateUtil.Int32).SetInt32(0, tnEmpresaID).UniqueResult()
+        session.CreateSQLQuery("delete from plantillascl_det where EmpresaID=?").SetInt32(0, tnEmpresaID).ExecuteUpdate()
         Return True
     End Function
 

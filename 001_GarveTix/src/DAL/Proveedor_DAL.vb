@@ -64,12 +64,12 @@ Public Class Proveedor_DAL
 
     Public Function GetAllByStringWhere(ByVal tcWhere As String) As IList(Of Proveedor)
         Dim session As ISession = NHSessionManager.Instance.GetSession(False)
-        Return session.CreateQuery("from Proveedor " + tcWhere + " order by Apellido limit 0, 100;").List(Of Proveedor)()
+        Return session.CreateQuery("from Proveedor " + tcWhere + " order by Apellido").SetMaxResults(100).List(Of Proveedor)()
     End Function
 
     Public Function GetAllByEmpresa(ByVal tnEmpresaID As Integer) As IList(Of Proveedor)
         Dim session As ISession = NHSessionManager.Instance.GetSession(False)
-        Return session.CreateQuery("from Proveedor where EmpresaID=? order by Apellidos").SetInt32(0, tnEmpresaID).List(Of Proveedor)()
+        Return session.CreateQuery("from Proveedor where EmpresaID=? order by Apellido").SetInt32(0, tnEmpresaID).List(Of Proveedor)()
     End Function
 
     Public Overloads Function GetLastID(ByVal tnEmpresaID As Integer) As Integer
