@@ -547,7 +547,7 @@ Public Class CFDIs
             ' The header that ended the previous call starts this one. Marking it as read makes
             ' the next header end this invoice.
             If Not tcLineToProcess Is Nothing AndAlso tcLineToProcess.Trim.Length > 0 Then
-                If tcLineToProcess.Substring(0, 3) = "EF|" OrElse tcLineToProcess.Substring(0, 4) = "EFS|" Then
+                If tcLineToProcess.Substring(0, 3) = "EF|" OrElse tcLineToProcess.Substring(0, 4) = "EFS|" OrElse tcLineToProcess.Substring(0, 3) = "CA|" Then
                     lbLeerEncabezado = True
                 End If
                 loErrores.Add(tcLineToProcess)
@@ -1974,7 +1974,7 @@ Public Class CFDIs
 
                         If lnTasasiVA(lnIndexIVA) = 0 Then
                             toKeyValuePairs.Set("Tot_IVA_TrasladadoCeroBase", String.Format("{0:#################0.######}", lnIVA(lnIndexIVA)))
-                            toKeyValuePairs.Set("Tot_IVA_TrasladadoCero", String.Format("{0:#################0.######}", lnIVA(lnIndexIVA)))
+                            toKeyValuePairs.Set("Tot_IVA_TrasladadoCero", String.Format("{0:#################0.######}", lnTasasIVA_Desglose(lnIndexIVA)))
                         ElseIf lnTasasiVA(lnIndexIVA) = 11 Then
                             toKeyValuePairs.Set("Tot_IVA_TrasladadoFronteraBase", String.Format("{0:#################0.######}", lnIVA(lnIndexIVA)))
                             toKeyValuePairs.Set("Tot_IVA_TrasladadoFrontera", String.Format("{0:#################0.######}", lnTasasIVA_Desglose(lnIndexIVA)))
