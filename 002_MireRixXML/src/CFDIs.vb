@@ -407,7 +407,7 @@ Public Class CFDIs
     ''' <summary>
     ''' Returns the date to stamp on the next invoice. It is never earlier than the company's last
     ''' invoice date from GetLastDate. When a billing period "year/month" is configured and the
-    ''' date's year differs, the date is moved to the end of that period. An unconfigured or
+    ''' date's year or month differs, the date is moved to the end of that period. An unconfigured or
     ''' unparsable period skips that adjustment.
     ''' </summary>
     Public Shared Function ValidaFecha(ByVal tnEmpresaID As Integer, ByVal tdFecha As DateTime) As DateTime
@@ -433,7 +433,7 @@ Public Class CFDIs
 
         If Val(lcAno) <= 0 Or Val(lcMes) <= 0 Then
 
-        ElseIf tdFecha.Year <> Val(lcAno) Or tdFecha.Year <> Val(lcAno) Then
+        ElseIf tdFecha.Year <> Val(lcAno) Or tdFecha.Month <> Val(lcMes) Then
             tdFecha = ldMaxFecha
             ' Last day of the configured month at 20:01:21: the first of the month, plus one
             ' month, minus one day. A period of year/3 gives the 31st of March of that year at
