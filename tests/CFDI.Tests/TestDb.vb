@@ -36,7 +36,7 @@ Public Module Datos
     Public Function NuevaEmpresa(Optional ByVal tcSerie As String = "A", Optional ByVal tnFolioFinal As Decimal = 100) As GarveTix.BOs.Empresa
         Dim loDal As New GarveTix.DAL.DAL_Generic
         Dim lnEmp = NuevaEmpresaID()
-        Dim loEmp As New GarveTix.BOs.Empresa With {.EmpresaID = lnEmp, .Nombre = "Empresa " & lnEmp, .RFC = "AAA" & lnEmp & "01AA", .Codigo = "E" & lnEmp, .Status = 1}
+        Dim loEmp As New GarveTix.BOs.Empresa With {.EmpresaID = lnEmp, .Nombre = "Empresa " & lnEmp, .RFC = "AAA" & lnEmp & "01AAA", .Codigo = "E" & lnEmp, .Status = 1}
         loDal.Save(loEmp)
         loDal.Save(New GarveTix.BOs.Sucursal With {.EmpresaID = lnEmp, .SucursalID = 0, .Nombre = "Matriz", .Status = 1, .SerieFactura = tcSerie, .SerieNotaCredito = tcSerie, .SerieNotaDebito = tcSerie})
         loDal.Save(New GarveTix.BOs.Folios With {.EmpresaID = lnEmp, .Serie = tcSerie, .FolioInicial = 1, .FolioFinal = tnFolioFinal, .SiguienteFolio = 1, .NumeroAprobacion = 77, .AnoAprobacion = 2010, .ModalidadComprobante = 1, .nStatus = 1})
