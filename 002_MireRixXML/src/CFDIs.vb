@@ -286,7 +286,7 @@ Public Class CFDIs
         ' in this literal, SHA-1 from it on.
         If tdFecha < CType("2011/1/1 00:00:00", Date) Then
             'Usa MD5 para firmar
-            Return GeneraSello(tcTextoASellar, loCertificado.getLlavePrivadaBytes(), loCertificado.getLlavePrivadaPwd(), loCertificado.getCertificadoBytes(), tcCertificadoSerie, tcError.Trim, "md5")
+            Return GeneraSello(tcTextoASellar, loCertificado.getLlavePrivadaBytes(), loCertificado.getLlavePrivadaPwd(), loCertificado.getCertificadoBytes(), tcCertificadoSerie, tcError, "md5")
         Else
             'A partir del 1o de enero del 2011 se debe usar SHA-1 para firmar
             Return GeneraSello(tcTextoASellar, loCertificado.getLlavePrivadaBytes(), loCertificado.getLlavePrivadaPwd(), loCertificado.getCertificadoBytes(), tcCertificadoSerie, tcError, "sha-1")

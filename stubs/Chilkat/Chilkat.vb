@@ -1,11 +1,13 @@
 ' Stand-in for the commercial Chilkat component, which no package registry serves: only the members
 ' that CFDIs.GeneraSello calls, doing the real work through BouncyCastle and .NET's own RSA.
-' Rsa.UnlockComponent is the component's licence check: it refuses unless a test has called
-' Rsa.TestUnlock first.
+' Rsa.UnlockComponent is the component's licence check: it refuses unless a test has set
+' Rsa.TestUnlocked first.
 Imports System.Security.Cryptography
 Imports System.Text
 Imports Org.BouncyCastle.Crypto.Parameters
 Imports Org.BouncyCastle.Security
+
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("CFDI.Tests")>
 
 ''' <summary>A private key loaded from encrypted PKCS#8 (DER).</summary>
 Public Class PrivateKey
@@ -49,21 +51,18 @@ End Class
 
 ''' <summary>RSA signatures (PKCS#1 v1.5) of text, returned in the EncodingMode.</summary>
 Public Class Rsa
-    Private Shared pbUnlocked As Boolean = False
     Private poRsa As RSACryptoServiceProvider
 
     Public Property LittleEndian As Boolean = False
     Public Property Charset As String = "utf-8"
     Public Property EncodingMode As String = "base64"
 
-    ''' <summary>Unlocks the stand-in for the calling test run; nothing outside the tests calls it.</summary>
-    Public Shared Sub TestUnlock()
-        pbUnlocked = True
-    End Sub
+    ''' <summary>Only the test assembly sees it, to unlock or lock the stand-in; False otherwise.</summary>
+    Friend Shared Property TestUnlocked As Boolean = False
 
     ''' <summary>The licence check: no unlock code is accepted here.</summary>
     Public Function UnlockComponent(ByVal tcUnlockCode As String) As Boolean
-        Return pbUnlocked
+        Return TestUnlocked
     End Function
 
     Public Function ImportPrivateKey(ByVal tcXml As String) As Boolean
@@ -79,7 +78,7 @@ Public Class Rsa
 
     ''' <summary>Signs the text in Charset with the hash named ("md5", "sha-1", ...); "" on failure.</summary>
     Public Function SignStringENC(ByVal tcText As String, ByVal tcHashAlg As String) As String
-        If Not pbUnlocked OrElse poRsa Is Nothing Then Return ""
+        If Not TestUnlocked OrElse poRsa Is Nothing Then Return ""
         Try
             Dim laSig = poRsa.SignData(Encoding.GetEncoding(Charset).GetBytes(tcText), tcHashAlg.Replace("-", "").ToUpper())
             If LittleEndian Then Array.Reverse(laSig)
