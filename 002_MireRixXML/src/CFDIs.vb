@@ -592,8 +592,9 @@ Public Class CFDIs
             Loop While Not lcActualLine Is Nothing
 
 
-            ' When the file is exhausted, the reader is closed and toReader is cleared.
-            If lioFileReader.EndOfStream Then
+            ' When the file is exhausted and no header waits for the next call, the reader is closed
+            ' and toReader is cleared.
+            If lioFileReader.EndOfStream AndAlso tcLineToProcess Is Nothing Then
                 lioFileReader.Close()
                 toReader = Nothing
             End If

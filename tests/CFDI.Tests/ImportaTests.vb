@@ -95,3 +95,14 @@ Public Class ImportaReglasTests
         Next
     End Sub
 End Class
+
+Public Class ImportaFinDeArchivoTests
+    <Fact>
+    Public Sub UnaCancelacionEnLaUltimaLinea()
+        Dim loEmp = NuevaEmpresaCFDI()
+        Dim lcTexto = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "solicitud.txt"))
+        Dim loBloques = Importa(Archivo(lcTexto.Substring(0, lcTexto.IndexOf("EFS|")), loEmp))
+        Assert.Equal(2, loBloques.Count)
+        Assert.Equal("15", loBloques(1).Item1.DocumentElement.GetAttribute("folio"))
+    End Sub
+End Class
