@@ -47,21 +47,6 @@ Namespace Cfdv3
         <XmlAttribute()> Public nombre As String
     End Class
 
-    ''' <summary>A fiscal address: calle, municipio, estado, pais and codigoPostal are required.</summary>
-    <XmlType([Namespace]:="http://www.sat.gob.mx/cfd/3")>
-    Public Class t_UbicacionFiscal
-        <XmlAttribute()> Public calle As String
-        <XmlAttribute()> Public noExterior As String
-        <XmlAttribute()> Public noInterior As String
-        <XmlAttribute()> Public colonia As String
-        <XmlAttribute()> Public localidad As String
-        <XmlAttribute()> Public referencia As String
-        <XmlAttribute()> Public municipio As String
-        <XmlAttribute()> Public estado As String
-        <XmlAttribute()> Public pais As String
-        <XmlAttribute()> Public codigoPostal As String
-    End Class
-
     ''' <summary>An address where only pais is required.</summary>
     <XmlType([Namespace]:="http://www.sat.gob.mx/cfd/3")>
     Public Class t_Ubicacion
@@ -75,6 +60,12 @@ Namespace Cfdv3
         <XmlAttribute()> Public estado As String
         <XmlAttribute()> Public pais As String
         <XmlAttribute()> Public codigoPostal As String
+    End Class
+
+    ''' <summary>A fiscal address: the schema also requires calle, municipio, estado and codigoPostal.</summary>
+    <XmlType([Namespace]:="http://www.sat.gob.mx/cfd/3")>
+    Public Class t_UbicacionFiscal
+        Inherits t_Ubicacion
     End Class
 
     ''' <summary>Items holds the concept's CuentaPredial, InformacionAduanera and Parte entries.</summary>

@@ -39,7 +39,7 @@ Public Class Certificados_DAL
         Return toLs
     End Function
 
-    ''' <summary>Regresa el folio mas pequeño; si no hay datos, regresa 0</summary> 
+    ''' <summary>Regresa el CertID mas pequeño; si no hay datos, regresa 0</summary> 
     Public Function GetFirstCertIDByEmpresaID(ByVal tnEmpresaID As Integer) As Integer
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False)
         Dim loValue As Object = currentSession.CreateQuery("Select Min(f.CertID) from Certificados f Where f.EmpresaID=?").SetInt32(0, tnEmpresaID).UniqueResult()
@@ -72,7 +72,7 @@ Public Class Certificados_DAL
         End If
     End Function
 
-    ''' <summary>Regresa el folio previo; si no hay datos, regresa 0</summary>
+    ''' <summary>Regresa el CertID previo; si no hay datos, regresa 0</summary>
     Public Function GetPreviousByEmpresaID(ByVal tnEmpresaID As Integer, ByVal tnCertID As Decimal) As Integer
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False)
         Dim loValue As Object = currentSession.CreateQuery("Select MAX(f.CertID) from Certificados as f Where f.EmpresaID=? and f.CertID<?").SetInt32(0, tnEmpresaID).SetDecimal(1, tnCertID).UniqueResult()
