@@ -35,9 +35,14 @@ Public Module CfdiDatos
         Return lcArchivo
     End Function
 
+    ''' <summary>The text of the sample request file, Data/solicitud.txt.</summary>
+    Public Function TextoSolicitud() As String
+        Return File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "solicitud.txt"))
+    End Function
+
     ''' <summary>The sample request file, with each (old, new) pair replaced in its text.</summary>
     Public Function Solicitud(ByVal toEmp As Empresa, ParamArray tcCambios() As String) As String
-        Dim lcTexto = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "solicitud.txt"))
+        Dim lcTexto = TextoSolicitud()
         For lnI = 0 To tcCambios.Length - 1 Step 2
             lcTexto = lcTexto.Replace(tcCambios(lnI), tcCambios(lnI + 1))
         Next

@@ -87,7 +87,7 @@ Public Class ImportaReglasTests
     <Fact>
     Public Sub ArchivosDosYWindows()
         Dim loEmp = NuevaEmpresaCFDI()
-        Dim lcTexto = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "solicitud.txt"))
+        Dim lcTexto = TextoSolicitud()
         For Each loCaso In {Tuple.Create("_DOS.TXT", Encoding.GetEncoding(437)), Tuple.Create("_WIN.TXT", Encoding.Default)}
             Dim loBloque = Importa(Archivo(lcTexto, loEmp, loCaso.Item1, loCaso.Item2))(0)
             Assert.Equal("", loBloque.Item2)
@@ -100,7 +100,7 @@ Public Class ImportaFinDeArchivoTests
     <Fact>
     Public Sub UnaCancelacionEnLaUltimaLinea()
         Dim loEmp = NuevaEmpresaCFDI()
-        Dim lcTexto = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "solicitud.txt"))
+        Dim lcTexto = TextoSolicitud()
         Dim loBloques = Importa(Archivo(lcTexto.Substring(0, lcTexto.IndexOf("EFS|")), loEmp))
         Assert.Equal(2, loBloques.Count)
         Assert.Equal("15", loBloques(1).Item1.DocumentElement.GetAttribute("folio"))
