@@ -1,3 +1,4 @@
+Imports GarveTix.myShared.NH_DAL
 Imports GarveTix.BOs
 Imports GarveTix.DAL
 
@@ -86,6 +87,33 @@ Public Class FacturasTests
         Assert.True(loDet.DeleteByID(lnEmp, "F", 1))
         Assert.Empty(loDet.GetByFactura(lnEmp, "F", 1))
         Assert.Empty(New FacturaCL_DAL().GetByFacturaID(lnEmp, "F", 1))
+    End Sub
+
+    <Fact>
+    Public Sub IDsDeFacturaRenglonYAduana()
+        Dim lnEmp = NuevaEmpresaID()
+        Dim loDal As New Factura_DAL
+        loDal.Save(NuevaFactura(lnEmp, 1, #1/1/2011#))
+        loDal.FlushSession()
+        Dim lnPrimera = loDal.GetLastID(lnEmp)
+        loDal.Save(NuevaFactura(lnEmp, 2, #1/2/2011#))
+        loDal.Save(New FacturaDet With {.EmpresaID = lnEmp, .Serie = "F", .Folio = 2, .Renglon = 1, .ProductoID = "7"})
+        loDal.Save(New FacturaDet With {.EmpresaID = lnEmp, .Serie = "F", .Folio = 2, .Renglon = 2, .ProductoID = "8"})
+        loDal.Save(New FacturaDet With {.EmpresaID = lnEmp, .Serie = "F", .Folio = 2, .Renglon = 3, .ProductoID = "7"})
+        loDal.Save(New FacturaDetAduanera With {.EmpresaID = lnEmp, .Serie = "F", .Folio = 2, .Renglon = 3, .Pedimento = "10 47 3807 0001234", .Aduana = 47})
+        loDal.FlushSession() : loDal.CloseSession()
+
+        Dim lnSegunda = loDal.GetLastID(lnEmp)
+        Assert.True(lnSegunda > lnPrimera)
+        Dim loDet As New FacturaDet_DAL
+        Assert.Equal(0, loDet.GetLastID(lnPrimera))
+        Dim lnRenglon3 = loDet.GetLastID(lnSegunda)
+        Assert.Equal(3, loDet.GetById(lnSegunda, 7, lnRenglon3).Renglon)
+        Assert.Null(loDet.GetById(lnSegunda, 8, lnRenglon3))
+        Assert.Equal({1, 3}, loDet.GetByProducto(lnSegunda, 7).Select(Function(d) d.Renglon).ToArray())
+        Dim lnAduanera As Integer = NHSessionManager.Instance.GetSession(False).CreateSQLQuery("select FacturaDetAduaneraID from facturadetaduanera where EmpresaID=?").SetInt32(0, lnEmp).UniqueResult()
+        Assert.Equal(47S, New FacturaDetAduanera_DAL().GetById(lnRenglon3, lnAduanera).Aduana)
+        Assert.Null(New FacturaDetAduanera_DAL().GetById(lnRenglon3 - 1, lnAduanera))
     End Sub
 
     <Fact>

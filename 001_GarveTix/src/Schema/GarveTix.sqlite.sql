@@ -93,6 +93,7 @@ CREATE TABLE IF NOT EXISTS empresa (
 );
 
 CREATE TABLE IF NOT EXISTS factura (
+    FacturaID INTEGER PRIMARY KEY AUTOINCREMENT,
     EmpresaID INTEGER,
     Folio NUMERIC,
     Serie TEXT,
@@ -149,7 +150,7 @@ CREATE TABLE IF NOT EXISTS factura (
     XML TEXT,
     PreFactura TEXT,
     nStatus INTEGER,
-    PRIMARY KEY (EmpresaID, Serie, Folio)
+    UNIQUE (EmpresaID, Serie, Folio)
 );
 
 CREATE TABLE IF NOT EXISTS factura_cl (
@@ -162,6 +163,8 @@ CREATE TABLE IF NOT EXISTS factura_cl (
 );
 
 CREATE TABLE IF NOT EXISTS facturadet (
+    FacturaDetID INTEGER PRIMARY KEY AUTOINCREMENT,
+    FacturaID INTEGER,
     EmpresaID INTEGER,
     Folio NUMERIC,
     Serie TEXT,
@@ -185,10 +188,20 @@ CREATE TABLE IF NOT EXISTS facturadet (
     PedimentoAduana TEXT,
     RetencionIVA4Porciento INTEGER,
     Acumulable INTEGER,
-    PRIMARY KEY (EmpresaID, Serie, Folio, Renglon)
+    UNIQUE (EmpresaID, Serie, Folio, Renglon)
 );
 
+-- A line takes the ID of its invoice, found by the invoice key.
+CREATE TRIGGER IF NOT EXISTS facturadet_facturaid AFTER INSERT ON facturadet
+BEGIN
+    UPDATE facturadet SET FacturaID = (SELECT f.FacturaID FROM factura f
+        WHERE f.EmpresaID = NEW.EmpresaID AND f.Serie = NEW.Serie AND f.Folio = NEW.Folio)
+    WHERE FacturaDetID = NEW.FacturaDetID;
+END;
+
 CREATE TABLE IF NOT EXISTS facturadetaduanera (
+    FacturaDetAduaneraID INTEGER PRIMARY KEY AUTOINCREMENT,
+    FacturaDetID INTEGER,
     EmpresaID INTEGER,
     Folio NUMERIC,
     Serie TEXT,
@@ -199,8 +212,16 @@ CREATE TABLE IF NOT EXISTS facturadetaduanera (
     Patente INTEGER,
     Fecha DATETIME,
     AduanaNombre TEXT,
-    PRIMARY KEY (EmpresaID, Serie, Folio, Renglon, Pedimento, Aduana, Seccion, Patente)
+    UNIQUE (EmpresaID, Serie, Folio, Renglon, Pedimento, Aduana, Seccion, Patente)
 );
+
+-- A customs record takes the ID of its invoice line, found by the line key.
+CREATE TRIGGER IF NOT EXISTS facturadetaduanera_facturadetid AFTER INSERT ON facturadetaduanera
+BEGIN
+    UPDATE facturadetaduanera SET FacturaDetID = (SELECT d.FacturaDetID FROM facturadet d
+        WHERE d.EmpresaID = NEW.EmpresaID AND d.Serie = NEW.Serie AND d.Folio = NEW.Folio AND d.Renglon = NEW.Renglon)
+    WHERE FacturaDetAduaneraID = NEW.FacturaDetAduaneraID;
+END;
 
 CREATE TABLE IF NOT EXISTS facturadetparte (
     EmpresaID INTEGER,
