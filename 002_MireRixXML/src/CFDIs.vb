@@ -1278,7 +1278,7 @@ Public Class CFDIs
                                 tcErrores &= "El registro DF está incompleto. Le faltan campos. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 Return Loxmldoc
                             Else
-                                If Not laPartidas Is Nothing AndAlso laPartidas.Length > 0 Then
+                                If Not laPartidas Is Nothing AndAlso laPartidas.Length > 0 AndAlso tcErrores.Length = 0 Then
                                     'Se guarda el detalle que se haya creado
                                     If lbAcumulable Then
                                         ' Partidas collected since the previous DF or DFS belong
@@ -1485,7 +1485,7 @@ Public Class CFDIs
                                 tcErrores &= "El registro DFS está incompleto. Le faltan campos. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 Return Loxmldoc
                             Else
-                                If Not laPartidas Is Nothing AndAlso laPartidas.Length > 0 Then
+                                If Not laPartidas Is Nothing AndAlso laPartidas.Length > 0 AndAlso tcErrores.Length = 0 Then
                                     'Se guarda el detalle que se haya creado
                                     If lbAcumulable Then
                                         loConceptos(loConceptos.Count - 1).Items = laPartidas

@@ -42,8 +42,6 @@ Public Class ImportaReglasTests
     <Fact>
     Public Sub ImportesEIVAContraElEncabezado()
         Dim loEmp = NuevaEmpresaCFDI()
-        ' Sin cuenta predial: tras un error en el encabezado, las partidas de un concepto no guardado
-        ' hacen fallar la lectura y el mensaje se pierde.
         Assert.Contains("El campo 'Total' de la factura no concuerda", Importa(Solicitud(loEmp, EF, "|900.00|144.00|0|0|0|1050.00|", "|CP-123|", "||"))(0).Item2)
         Assert.Contains("No cuadra el IVA de las partidas", Importa(Solicitud(loEmp, EF, "|900.00|150.00|0|0|0|1050.00|"))(0).Item2)
         Assert.Contains("El Importe de un Concepto es inválido", Importa(Solicitud(loEmp, "Servicio|500.00|500.00", "Servicio|500.00|510.00"))(0).Item2)
@@ -62,6 +60,16 @@ Public Class ImportaReglasTests
         Assert.Equal("", loBloque.Item2)
         Assert.Equal("500", loBloque.Item3("Tot_IVA_TrasladadoCeroBase"))
         Assert.Equal("0", loBloque.Item3("Tot_IVA_TrasladadoCero"))
+    End Sub
+
+    <Fact>
+    Public Sub ErrorDeEncabezadoAntesDeUnaCuentaPredial()
+        Dim loEmp = NuevaEmpresaCFDI()
+        Dim lcErrores = Importa(Archivo("EF|2.0.2|{RFC}|0|PF-12|A||||Contado|100.00|||100.00|16.00|0|0|0|116.00|Efectivo|ingreso||1||0|||||" & vbLf &
+            "RE|PEPJ800101AB1|Juan|Hidalgo|5|2|Centro|León||León|Guanajuato|México|37000" & vbLf &
+            "DF|1|2|pza|Tornillo|25.00|50.00|16|8.00|0|0|CP-9|S" & vbLf & "DF|2|2|pza|Clavo|25.00|50.00|16|8.00|0|0||S" & vbLf & "FN|", loEmp))(0).Item2
+        Assert.Contains("El campo 'Forma de pago' no fué especificado en el registro EF", lcErrores)
+        Assert.DoesNotContain("Error al leer el archivo", lcErrores)
     End Sub
 
     <Fact>
