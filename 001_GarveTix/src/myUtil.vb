@@ -55,7 +55,7 @@ Public Class myUtil
         lcCompressor.Close()
         lcMemoryStream.Close()
 
-        Return lcMemoryStream.GetBuffer
+        Return lcMemoryStream.ToArray
     End Function
 #End Region
 
@@ -74,7 +74,9 @@ Public Class myUtil
             loCryptoStream.Write(tbaData, 0, tbaData.Length)
             loCryptoStream.Close()
         Catch loError As Exception
-
+            ' A wrong key or IV, or corrupted data, fails on the final block: the caller gets the
+            ' error, not partial bytes.
+            Throw
         End Try
 
         loMemoryStream.Close()

@@ -160,6 +160,7 @@ Public Class FoliosTests
         Assert.False(loDal.VerificaDescobijoFoliosEnRango(loEmp.EmpresaID, "V", 11, 49, lnCant))
         Assert.Equal(1, loDal.VerificaFolios(loEmp.EmpresaID, "V", 50, 150))
         Assert.Equal(0, loDal.VerificaFolios(loEmp.EmpresaID, "V", 101, 150))
+        Assert.Equal(1, loDal.VerificaFolios(loEmp.EmpresaID, "V", 0, 150))
         Assert.Equal(3, loDal.GetCountFacturasByEmpresa(loEmp.EmpresaID))
     End Sub
 
@@ -209,6 +210,10 @@ Public Class ConfiguraTests
         Assert.Equal({CByte(1), CByte(2), CByte(3)}, loDal.getParametroNivelEmpresaBytes(lnEmp, lcNombre & " b"))
         Assert.Equal("equipo", loDal.getParametroNivelEstaComputadora(lcNombre))
         Assert.Equal({CByte(4), CByte(5)}, loDal.getParametroNivelEstaComputadoraBytes(lcNombre & " b"))
+        ' Un valor de más de 2.3 MB se lee completo.
+        Dim laGrande(2400000) As Byte : laGrande(2400000) = 7
+        loDal.setParametroNivelEstaComputadoraBytes(lcNombre & " g", laGrande)
+        Assert.Equal(laGrande, loDal.getParametroNivelEstaComputadoraBytes(lcNombre & " g"))
 
         ' Lo que no existe: texto vacío, Nothing en bytes de la base, arreglo vacío en el equipo.
         loDal.setParametroNivelGeneral(lcNombre, "otro") : loDal.FlushSession()

@@ -21,6 +21,8 @@ Public Class FacturasTests
         loDal.FlushSession() : loDal.CloseSession()
 
         Assert.Equal(60D, loDal.GetById(lnEmp, "F", 6).Total)
+        ' El mismo folio con otra escala es la misma factura, también en un HashSet.
+        Assert.Contains(NuevaFactura(lnEmp, 6.00D, Nothing), New HashSet(Of Factura) From {loDal.GetById(lnEmp, "F", 6)})
         Assert.Equal(3, loDal.GetByCliente(lnEmp, 1).Count)
         Assert.Equal({6D, 7D}, loDal.GetByRangoDeFolios(lnEmp, "F", 6, 9).Select(Function(f) f.Folio).ToArray())
         ' Mes del reporte a dos dígitos: "03" encuentra, "3" no.

@@ -10,6 +10,8 @@ Public Class MyUtilTests
         Dim laData = Encoding.UTF8.GetBytes(New String("a"c, 10000) & "ñ fin")
         Dim laZip = myUtil.Comprime(CType(laData.Clone, Byte()))
         Assert.True(laZip.Length < laData.Length)
+        ' El gzip termina en la longitud original, sin ceros de relleno detrás.
+        Assert.Equal(laData.Length, BitConverter.ToInt32(laZip, laZip.Length - 4))
         Assert.Equal(laData, myUtil.Descomprime(laZip))
     End Sub
 
@@ -20,7 +22,7 @@ Public Class MyUtilTests
         Assert.Equal(32, laCifrado.Length)
         Assert.Equal(laData, myUtil.Desencripta(CType(laCifrado.Clone, Byte()), paIV, paKey))
         Dim laOtra = CType(paKey.Clone, Byte()) : laOtra(0) = 0
-        Assert.NotEqual(laData, myUtil.Desencripta(laCifrado, paIV, laOtra))
+        Assert.Throws(Of Security.Cryptography.CryptographicException)(Function() myUtil.Desencripta(laCifrado, paIV, laOtra))
     End Sub
 
     <Fact>

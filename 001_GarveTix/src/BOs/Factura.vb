@@ -694,7 +694,7 @@ Namespace BOs
                 "Factura" & "|" & _
                 pnEmpresaID & "|" & _
                 pcSerie & "|" & _
-                pnFolio
+                pnFolio.ToString("G29")
 
             Return sHash.GetHashCode()
 

@@ -98,7 +98,7 @@ Namespace BOs
                 "Factura" & "|" & _
                 pnEmpresaID & "|" & _
                 pcSerie & "|" & _
-                pnFolio & "|" & CampoID
+                pnFolio.ToString("G29") & "|" & CampoID
 
             Return sHash.GetHashCode()
 

@@ -283,7 +283,7 @@ Namespace BOs
             ' The "|" separators keep neighbouring values apart. Without them, EmpresaID 1 with
             ' Serie "23" and EmpresaID 12 with Serie "3" would both give "123". The type prefix
             ' gives other entities with the same key values a different hash.
-            result = ("FacturaDet|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio & "|" & pnRenglon).GetHashCode
+            result = ("FacturaDet|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio.ToString("G29") & "|" & pnRenglon).GetHashCode
             Return result
         End Function
 

@@ -135,7 +135,7 @@ Namespace BOs
 
         Public Overrides Function GetHashCode() As Integer
             Dim result As Integer
-            result = ("FacturaDetAduanera|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio & "|" & pnRenglon & "|" & pcPedimento & "|" & CInt(pnAduana) & "|" & CInt(pnSeccion) & "|" & pnPatente).GetHashCode
+            result = ("FacturaDetAduanera|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio.ToString("G29") & "|" & pnRenglon & "|" & pcPedimento & "|" & CInt(pnAduana) & "|" & CInt(pnSeccion) & "|" & pnPatente).GetHashCode
             Return result
         End Function
     End Class

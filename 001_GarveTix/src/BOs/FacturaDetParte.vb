@@ -181,7 +181,7 @@ Namespace BOs
             ' The prefix differs from the one in FacturaDet, so a part and its line hash
             ' differently even though they share the first four key values. Example text:
             ' "FacturaDetParte|1|A|100|2|1".
-            result = ("FacturaDetParte|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio & "|" & pnRenglon & "|" & pnRenglonParte).GetHashCode
+            result = ("FacturaDetParte|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio.ToString("G29") & "|" & pnRenglon & "|" & pnRenglonParte).GetHashCode
             Return result
         End Function
 

@@ -112,7 +112,7 @@ Namespace BOs
                 "Factura_Addenda" & "|" & _
                 pnEmpresaID & "|" & _
                 pcSerie & "|" & _
-                pnFolio & "|" & CampoID
+                pnFolio.ToString("G29") & "|" & CampoID
 
             Return sHash.GetHashCode()
 

@@ -232,7 +232,7 @@ Namespace BOs
         Public Overrides Function GetHashCode() As Integer
             Dim result As Integer
             ' Example: company 1, series "A" and starting folio 1 hash the text "Folios|1|A|1".
-            result = ("Folios|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolioInicial).GetHashCode
+            result = ("Folios|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolioInicial.ToString("G29")).GetHashCode
             Return result
         End Function
 

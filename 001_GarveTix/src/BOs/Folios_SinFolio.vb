@@ -217,7 +217,7 @@ Namespace BOs
             Dim result As Integer
             ' The prefix differs from the one in Folios, so the two classes also hash apart for
             ' the same key. Example text: "FoliosSinFolio|1|A|1".
-            result = ("FoliosSinFolio|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolioInicial).GetHashCode
+            result = ("FoliosSinFolio|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolioInicial.ToString("G29")).GetHashCode
             Return result
         End Function
 

@@ -75,7 +75,7 @@ Namespace BOs
             ' Key order is EmpresaID, SucursalID, Folio, so EmpresaID 1, SucursalID 2 and Folio 15
             ' hash "PFactura|1|2|15". The pipes keep 1|23 apart from 12|3. Changing a key field
             ' while the object is hashed strands it.
-            Return ("PFactura" & "|" & pnEmpresaID & "|" & pnSucursalID & "|" & pnFolio).GetHashCode()
+            Return ("PFactura" & "|" & pnEmpresaID & "|" & pnSucursalID & "|" & pnFolio.ToString("G29")).GetHashCode()
         End Function
 
 

@@ -47,7 +47,7 @@ Namespace BOs
         Public Overrides Function GetHashCode() As Integer
             ' EmpresaID 1, SucursalID 2, Folio 15 and Renglon 3 hash "PFacturaDet|1|2|15|3". Do
             ' not change a key field while the line is in a hashed set.
-            Return ("PFacturaDet" & "|" & pnEmpresaID & "|" & pnSucursalID & "|" & pnFolio & "|" & pnRenglon).GetHashCode()
+            Return ("PFacturaDet" & "|" & pnEmpresaID & "|" & pnSucursalID & "|" & pnFolio.ToString("G29") & "|" & pnRenglon).GetHashCode()
         End Function
 
 

@@ -41,7 +41,7 @@ Namespace BOs
             ' Uses the same five fields as Equals, pipe-separated so that 1|23 and 12|3 stay
             ' apart. For example, "PFacturaDetParte|1|2|15|3|1". Changing a key field while the
             ' object is hashed strands it.
-            Return ("PFacturaDetParte" & "|" & pnEmpresaID & "|" & pnSucursalID & "|" & pnFolio & "|" & pnRenglon & "|" & pnRenglonParte).GetHashCode()
+            Return ("PFacturaDetParte" & "|" & pnEmpresaID & "|" & pnSucursalID & "|" & pnFolio.ToString("G29") & "|" & pnRenglon & "|" & pnRenglonParte).GetHashCode()
         End Function
 
 

@@ -344,7 +344,7 @@ Public Class Configura_DAL
         ' Unlike the database levels, a missing file yields an empty array, not Nothing.
         Dim labValor() As Byte = {}
         ' A VB upper bound of 3145728 gives 3,145,729 chars. ReadBlock fills at most 3,145,728 of
-        ' them, which decodes to at most 2,359,296 bytes.
+        ' them; a longer file is read to its end after them.
         Dim lcBuffer(3145728) As Char
         Dim laFilenames() As String
         Dim lcFilename As String = ISOLATED_STORAGE_APP_PREFIX & tcNombre & ".txt"
@@ -358,7 +358,7 @@ Public Class Configura_DAL
             lnCount = lSR.ReadBlock(lcBuffer, 0, 3145728)
             ' Only the lnCount characters actually read are decoded, so the unused tail of the
             ' buffer is ignored.
-            labValor = Convert.FromBase64String(New String(lcBuffer, 0, lnCount))
+            labValor = Convert.FromBase64String(New String(lcBuffer, 0, lnCount) & lSR.ReadToEnd())
             lSR.Close()
             lISFS.Close()
         End If

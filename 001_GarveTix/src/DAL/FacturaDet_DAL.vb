@@ -49,7 +49,7 @@ Public Class FacturaDet_DAL
     Public Function CotieneDetalles(ByVal tnEmpresaID As Integer, ByVal tcSerie As String, ByVal tnFolio As Decimal, ByVal tnRenglon As Integer) As Boolean
         Dim nCant As Integer
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
-        Dim oCommand As IDbCommand = oSession.Connection.CreateCommand
+        Using oCommand As IDbCommand = oSession.Connection.CreateCommand
         ' The one command and its @Serie parameter are reused for both queries, so the parameter
         ' is added once before either runs. A null series is sent as an empty string.
         Dim oParam As IDbDataParameter = oCommand.CreateParameter()
@@ -75,6 +75,7 @@ Public Class FacturaDet_DAL
         Else
             Return False
         End If
+        End Using
     End Function
     Public Function DeleteByID(ByVal tnEmpresaID As Integer, ByVal tcSerie As String, ByVal tnFolio As Decimal) As Boolean
         Dim Nada As Object

@@ -112,8 +112,8 @@ Namespace DAL
         End Function
 
         ''' <summary>
-        ''' Counts ranges of the serie containing either endpoint of the given range. Example:
-        ''' existing 1-100 and new 50-150 gives 1, because 50 lies inside 1-100.
+        ''' Counts ranges of the serie that overlap the given range. Example: existing 1-100 and
+        ''' new 50-150 gives 1, because 50 lies inside 1-100; so does 0-150, which encloses it.
         ''' </summary>
         Public Function VerificaFolios(ByVal tnEmpresaID As Integer, ByVal tcSerie As String, _
                                        ByVal tnFolioInicial As Decimal, ByVal tnFolioFinal As Decimal) As Integer
@@ -125,8 +125,8 @@ Namespace DAL
 
 
             lcSQL = "Select count(f.Serie) from Folios as f where f.EmpresaID=? and f.Serie=? and (" + _
-                    "? between f.FolioInicial and f.FolioFinal or " + _
-                    "? between f.FolioInicial and f.FolioFinal) "
+                    "? <= f.FolioFinal and " + _
+                    "? >= f.FolioInicial) "
             lnRegistros = session.CreateQuery(lcSQL) _
                 .SetInt32(0, tnEmpresaID) _
                 .SetString(1, tcSerie) _
@@ -431,6 +431,10 @@ Namespace DAL
                 ' exception.
                 tcError = tcError & "Se presentó un problema al intentar incrementar un folio :" & vbCrLf & _
                           myUtil.GetExceptionMessage(ex)
+                ' The increment was rolled back, so neither the folio nor its approval is issued.
+                lnFolio = 0
+                tnNumeroAprobacion = 0
+                tnAnoAprobacion = 0
                 CloseSession()
             End Try
 

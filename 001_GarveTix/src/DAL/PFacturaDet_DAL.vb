@@ -72,7 +72,7 @@ Public Class PFacturaDet_DAL
         Dim lcSQL As String
         Dim oSession = NHSessionManager.Instance.GetSession(False)
         ' One command is reused for both counts; only CommandText changes between them.
-        Dim cmd As IDbCommand = oSession.Connection.CreateCommand()
+        Using cmd As IDbCommand = oSession.Connection.CreateCommand()
         Dim resultado As Integer
 
         lcSQL = "SELECT COUNT(fd.Folio) FROM PFacturadet fd " + _
@@ -104,6 +104,7 @@ Public Class PFacturaDet_DAL
         Else
             Return False
         End If
+        End Using
     End Function
 
 #End Region
