@@ -95,6 +95,7 @@ Public Class CFDIs
         'Se cambia el directorio default al de los archivos XSLT
         lcCotalFile = My.Computer.FileSystem.CurrentDirectory
         My.Computer.FileSystem.CurrentDirectory = lcRom
+        Try
 
         loXTReaderR = New StreamReader("cadenaoriginal_3_0.xslt")
         loXmlReader = New XmlTextReader(loXTReaderR)
@@ -125,8 +126,12 @@ Public Class CFDIs
             lcCadena = lcCadena.Substring(1)
         End If
 
+        Finally
+        ' Also after an error: the XSLT file is closed and the directory restored.
+        If Not loXTReaderR Is Nothing Then loXTReaderR.Close()
         'Se regresa el directorio default a su ubicación original
         My.Computer.FileSystem.CurrentDirectory = lcCotalFile
+        End Try
 
         Return lcCadena
     End Function
@@ -158,6 +163,7 @@ Public Class CFDIs
         'Se cambia el directorio default al de los archivos XSLT
         lcCotalFile = My.Computer.FileSystem.CurrentDirectory
         My.Computer.FileSystem.CurrentDirectory = lcRom
+        Try
 
         loXTReaderR = New StreamReader("cadenaoriginal_TFD_1_0.xslt")
         loXmlReader = New XmlTextReader(loXTReaderR)
@@ -186,8 +192,12 @@ Public Class CFDIs
             lcCadena = lcCadena.Substring(1)
         End If
 
+        Finally
+        ' Also after an error: the XSLT file is closed and the directory restored.
+        If Not loXTReaderR Is Nothing Then loXTReaderR.Close()
         'Se regresa el directorio default a su ubicación original
         My.Computer.FileSystem.CurrentDirectory = lcCotalFile
+        End Try
 
         Return lcCadena
     End Function
@@ -890,9 +900,9 @@ Public Class CFDIs
                             toKeyValuePairs.Set("Imprimir", lnImprimir.ToString("###0"))
 
                             ' Fields from position 30 on are free fields, with '\' turned into a
-                            ' line break. 32 fields fill entries 0 and 1. Exactly 30 fields give
-                            ' an empty array.
-                            ReDim tcCampoLibre(laVals.Length - 30 - 1)
+                            ' line break. 32 fields fill entries 0 and 1. 29 or 30 fields give an
+                            ' empty array.
+                            ReDim tcCampoLibre(Math.Max(laVals.Length - 30, 0) - 1)
                             If laVals.Length > 30 Then
                                 Dim lnIndex As Byte = 0
                                 For lnPos As Byte = 30 To laVals.Length - 1
