@@ -42,20 +42,20 @@ Public Class myUtil
     End Function
 
     Public Shared Function Comprime(ByRef tbaData As Byte()) As Byte()
-        Dim lcMemoryStream As MemoryStream
-        Dim lcCompressor As GZipStream
+        Dim loMemoryStream As MemoryStream
+        Dim loCompressor As GZipStream
 
-        lcMemoryStream = New MemoryStream()
-        lcCompressor = New GZipStream(lcMemoryStream, CompressionMode.Compress, True)
+        loMemoryStream = New MemoryStream()
+        loCompressor = New GZipStream(loMemoryStream, CompressionMode.Compress, True)
 
         'Usa el Array que se manda como parametro.
-        lcCompressor.Write(tbaData, 0, tbaData.Length)
+        loCompressor.Write(tbaData, 0, tbaData.Length)
         ' Closing the GZipStream writes the gzip footer; without it the data cannot be
         ' decompressed.
-        lcCompressor.Close()
-        lcMemoryStream.Close()
+        loCompressor.Close()
+        loMemoryStream.Close()
 
-        Return lcMemoryStream.ToArray
+        Return loMemoryStream.ToArray
     End Function
 #End Region
 
@@ -70,14 +70,10 @@ Public Class myUtil
         loRijndael = Rijndael.Create()
         loCryptoStream = New CryptoStream(loMemoryStream, loRijndael.CreateDecryptor(tbaKey, tbaIV), CryptoStreamMode.Write)
 
-        Try
-            loCryptoStream.Write(tbaData, 0, tbaData.Length)
-            loCryptoStream.Close()
-        Catch loError As Exception
-            ' A wrong key or IV, or corrupted data, fails on the final block: the caller gets the
-            ' error, not partial bytes.
-            Throw
-        End Try
+        ' A wrong key or IV, or corrupted data, fails on the final block: the caller gets the
+        ' error, not partial bytes.
+        loCryptoStream.Write(tbaData, 0, tbaData.Length)
+        loCryptoStream.Close()
 
         loMemoryStream.Close()
 
@@ -226,7 +222,7 @@ Public Class myUtil
     ''' Tokens are case-sensitive and replaced wherever they occur; other bracketed text stays as it
     ''' is.
     ''' </summary>
-    Public Shared Function ExpandeDirectosioDinamicos(ByVal tcString As String) As String
+    Public Shared Function ExpandeDirectoriosDinamicos(ByVal tcString As String) As String
         If tcString.Contains("[CommonAppData]") Then tcString = tcString.Replace("[CommonAppData]", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData))
         If tcString.Contains("[AppData]") Then tcString = tcString.Replace("[AppData]", Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
         If tcString.Contains("[LocalAppData]") Then tcString = tcString.Replace("[LocalAppData]", Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData))

@@ -41,10 +41,10 @@ Public Class MyUtilTests
     End Sub
 
     <Fact>
-    Public Sub ExpandeDirectosioDinamicos()
+    Public Sub ExpandeDirectoriosDinamicos()
         Dim lcAppData = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-        Assert.Equal(lcAppData & "/x/[Otro]/" & lcAppData, myUtil.ExpandeDirectosioDinamicos("[AppData]/x/[Otro]/[AppData]"))
-        Assert.Equal("[appdata]", myUtil.ExpandeDirectosioDinamicos("[appdata]"))
+        Assert.Equal(lcAppData & "/x/[Otro]/" & lcAppData, myUtil.ExpandeDirectoriosDinamicos("[AppData]/x/[Otro]/[AppData]"))
+        Assert.Equal("[appdata]", myUtil.ExpandeDirectoriosDinamicos("[appdata]"))
     End Sub
 
     <Fact>
