@@ -35,7 +35,7 @@ Namespace BOs
         ''' Used until a customs document date is assigned. It is parsed from text each time an
         ''' instance is created.
         ''' </summary>
-        Private pcPedimentoFecha As Date = CDate("2000/1/1")
+        Private pdPedimentoFecha As Date = CDate("2000/1/1")
         Private pcPedimentoAduana As String = ""
         Private pfRetencionIVA4Porciento As Boolean = False
         Private pfAcumulable As Boolean = False
@@ -221,10 +221,10 @@ Namespace BOs
 
         Public Overridable Property PedimentoFecha() As Date
             Get
-                Return pcPedimentoFecha
+                Return pdPedimentoFecha
             End Get
             Set(ByVal Value As Date)
-                pcPedimentoFecha = Value
+                pdPedimentoFecha = Value
             End Set
         End Property
 
@@ -279,12 +279,10 @@ Namespace BOs
         ''' lookups.
         ''' </summary>
         Public Overrides Function GetHashCode() As Integer
-            Dim result As Integer
             ' The "|" separators keep neighbouring values apart. Without them, EmpresaID 1 with
             ' Serie "23" and EmpresaID 12 with Serie "3" would both give "123". The type prefix
             ' gives other entities with the same key values a different hash.
-            result = ("FacturaDet|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio.ToString("G29") & "|" & pnRenglon).GetHashCode
-            Return result
+            Return ("FacturaDet|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio.ToString("G29") & "|" & pnRenglon).GetHashCode
         End Function
 
     End Class

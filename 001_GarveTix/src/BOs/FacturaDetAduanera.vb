@@ -134,9 +134,7 @@ Namespace BOs
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Dim result As Integer
-            result = ("FacturaDetAduanera|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio.ToString("G29") & "|" & pnRenglon & "|" & pcPedimento & "|" & CInt(pnAduana) & "|" & CInt(pnSeccion) & "|" & pnPatente).GetHashCode
-            Return result
+            Return ("FacturaDetAduanera|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio.ToString("G29") & "|" & pnRenglon & "|" & pcPedimento & "|" & pnAduana & "|" & pnSeccion & "|" & pnPatente).GetHashCode
         End Function
     End Class
 

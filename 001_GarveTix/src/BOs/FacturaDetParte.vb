@@ -26,7 +26,7 @@ Namespace BOs
         ''' <summary>
         ''' Same default customs date as FacturaDet, used until a date is assigned.
         ''' </summary>
-        Private pcPedimentoFecha As Date = CDate("2000/1/1")
+        Private pdPedimentoFecha As Date = CDate("2000/1/1")
         Private pcPedimentoAduana As String = ""
 
         Public Overridable Property EmpresaID() As Integer
@@ -146,10 +146,10 @@ Namespace BOs
 
         Public Overridable Property PedimentoFecha() As Date
             Get
-                Return pcPedimentoFecha
+                Return pdPedimentoFecha
             End Get
             Set(ByVal Value As Date)
-                pcPedimentoFecha = Value
+                pdPedimentoFecha = Value
             End Set
         End Property
 
@@ -177,12 +177,10 @@ Namespace BOs
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Dim result As Integer
             ' The prefix differs from the one in FacturaDet, so a part and its line hash
             ' differently even though they share the first four key values. Example text:
             ' "FacturaDetParte|1|A|100|2|1".
-            result = ("FacturaDetParte|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio.ToString("G29") & "|" & pnRenglon & "|" & pnRenglonParte).GetHashCode
-            Return result
+            Return ("FacturaDetParte|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolio.ToString("G29") & "|" & pnRenglon & "|" & pnRenglonParte).GetHashCode
         End Function
 
     End Class

@@ -157,19 +157,19 @@ Namespace BOs
             Try
                 '-----------------------------------------------------------------
                 'Desencriptar
-                Dim lnAes As Encoding
-                lnAes = System.Text.Encoding.UTF8
+                Dim loEncoding As Encoding
+                loEncoding = System.Text.Encoding.UTF8
 
                 ' A Nothing value here raises ArgumentNullException, and non-Base64 text raises
                 ' FormatException. Both land in the handlers below, as does an IV or key that is
                 ' not valid Base64.
-                Dim lnEncrypted As Byte() = Convert.FromBase64String(pcTimbradoContrasena) 'Lo que viene en la cadena
-                Dim lnClearText As Byte() = Nothing
+                Dim laEncrypted As Byte() = Convert.FromBase64String(pcTimbradoContrasena) 'Lo que viene en la cadena
+                Dim laClearText As Byte() = Nothing
 
                 '------------------------------------------------------------------
-                lnClearText = myUtil.Desencripta(lnEncrypted, Convert.FromBase64String(pcIV), Convert.FromBase64String(pcKey))
+                laClearText = myUtil.Desencripta(laEncrypted, Convert.FromBase64String(pcIV), Convert.FromBase64String(pcKey))
 
-                lcClearText = lnAes.GetString(lnClearText)
+                lcClearText = loEncoding.GetString(laClearText)
                 '------------------------------------------------------------------
             Catch ex As System.FormatException
                 ' Returns a random number as text, such as "0.705547500". Rnd gives a value from 0
@@ -230,10 +230,8 @@ Namespace BOs
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Dim result As Integer
             ' Example: company 1, series "A" and starting folio 1 hash the text "Folios|1|A|1".
-            result = ("Folios|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolioInicial.ToString("G29")).GetHashCode
-            Return result
+            Return ("Folios|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolioInicial.ToString("G29")).GetHashCode
         End Function
 
 

@@ -140,22 +140,21 @@ Namespace BOs
             Dim lcClearText As String
 
             Try
-                Dim lcTexto As String = ""
                 '-----------------------------------------------------------------
                 'Desencriptar
-                Dim lnAes As Encoding
-                lnAes = System.Text.Encoding.UTF8
+                Dim loEncoding As Encoding
+                loEncoding = System.Text.Encoding.UTF8
 
                 ' A stored value of Nothing raises ArgumentNullException, and non-Base64 text
                 ' raises FormatException. Both are caught below; any other exception passes to the
                 ' caller.
-                Dim lnEncrypted As Byte() = Convert.FromBase64String(pcTimbradoContrasena) 'Lo que viene en la cadena
-                Dim lnClearText As Byte() = Nothing
+                Dim laEncrypted As Byte() = Convert.FromBase64String(pcTimbradoContrasena) 'Lo que viene en la cadena
+                Dim laClearText As Byte() = Nothing
 
                 '------------------------------------------------------------------
-                lnClearText = myUtil.Desencripta(lnEncrypted, Convert.FromBase64String(pcIV), Convert.FromBase64String(pcKey))
+                laClearText = myUtil.Desencripta(laEncrypted, Convert.FromBase64String(pcIV), Convert.FromBase64String(pcKey))
 
-                lcClearText = lnAes.GetString(lnClearText)
+                lcClearText = loEncoding.GetString(laClearText)
                 '------------------------------------------------------------------
             Catch ex As System.FormatException
                 ' The fallback is a random number as text, such as "0.123456789", from Rnd
@@ -214,11 +213,9 @@ Namespace BOs
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Dim result As Integer
             ' The prefix differs from the one in Folios, so the two classes also hash apart for
             ' the same key. Example text: "FoliosSinFolio|1|A|1".
-            result = ("FoliosSinFolio|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolioInicial.ToString("G29")).GetHashCode
-            Return result
+            Return ("FoliosSinFolio|" & pnEmpresaID & "|" & pcSerie & "|" & pnFolioInicial.ToString("G29")).GetHashCode
         End Function
 
 

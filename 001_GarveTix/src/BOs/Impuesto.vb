@@ -99,11 +99,9 @@ Namespace BOs
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Dim result As Integer
             ' Uses the same three fields as Equals, in the order company, branch, tax. Example
             ' text: "Impuesto|1|2|5".
-            result = ("Impuesto|" & pnEmpresaID & "|" & pnSucursalID & "|" & pnImpuestoID).GetHashCode
-            Return result
+            Return ("Impuesto|" & pnEmpresaID & "|" & pnSucursalID & "|" & pnImpuestoID).GetHashCode
         End Function
 
     End Class

@@ -10,7 +10,7 @@ Namespace BOs
         Private pnPlantillaID As Integer = 0
         Private pcNombre As String = ""
         Private pcDescripcion As String = ""
-        Private pnModalidaRetenciones As Byte = 0
+        Private pnModalidadRetenciones As Byte = 0
         Private pnActivo As Byte = 0
 
 
@@ -68,16 +68,12 @@ Namespace BOs
             End Set
         End Property
 
-        ''' <summary>
-        ''' The property ModalidadRetenciones sits over the field pnModalidaRetenciones, so search
-        ''' for both spellings when renaming.
-        ''' </summary>
         Public Overridable Property ModalidadRetenciones() As Byte
             Get
-                Return pnModalidaRetenciones
+                Return pnModalidadRetenciones
             End Get
             Set(ByVal value As Byte)
-                pnModalidaRetenciones = value
+                pnModalidadRetenciones = value
             End Set
         End Property
 
