@@ -47,13 +47,13 @@ Public Class ClienteDom_DAL
 
     Public Function DeleteByEmpresa(ByVal tnEmpresaID As Integer) As Boolean
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False) 'begin the session on the database
-        Dim toVal As Object = currentSession.CreateSQLQuery("delete from clientedom where EmpresaID=?").SetInt32(0, tnEmpresaID).ExecuteUpdate()
+        currentSession.CreateSQLQuery("delete from clientedom where EmpresaID=?").SetInt32(0, tnEmpresaID).ExecuteUpdate()
         Return True
     End Function
 
     Public Function DeleteByCliente(ByVal tnEmpresaID As Integer, ByVal tnClienteID As Integer) As Boolean
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False) 'begin the session on the database
-        Dim toVal As Object = currentSession.CreateSQLQuery("delete from clientedom where EmpresaID=? and ClienteID=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnClienteID).ExecuteUpdate()
+        currentSession.CreateSQLQuery("delete from clientedom where EmpresaID=? and ClienteID=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnClienteID).ExecuteUpdate()
         Return True
     End Function
 

@@ -39,9 +39,9 @@ Public Class Cliente_DAL
 
     Public Function GetCountSucursalesByEmpresa(ByVal tnEmpresaID As Integer) As Integer
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False) 'begin the session on the database
-        Dim toLs As Integer
-        toLs = currentSession.CreateQuery("Select Count(cte.ClienteID) from Cliente as cte Where cte.EmpresaID=?").SetInt32(0, tnEmpresaID).UniqueResult()
-        Return toLs
+        Dim lnCantidad As Integer
+        lnCantidad = currentSession.CreateQuery("Select Count(cte.ClienteID) from Cliente as cte Where cte.EmpresaID=?").SetInt32(0, tnEmpresaID).UniqueResult()
+        Return lnCantidad
     End Function
 
     ''' <summary>Gets a list of Clientes, by its Apellido and Nombre is ordered</summary>
@@ -100,16 +100,16 @@ Public Class Cliente_DAL
 
     Public Function GetCountByEmpresa(ByVal tnEmpresaID As Integer) As Integer
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False) 'begin the session on the database
-        Dim toLs As Integer
-        toLs = currentSession.CreateQuery("Select Count(cte.ClienteID) from Cliente as cte Where cte.EmpresaID=?").SetInt32(0, tnEmpresaID).UniqueResult()
-        Return toLs
+        Dim lnCantidad As Integer
+        lnCantidad = currentSession.CreateQuery("Select Count(cte.ClienteID) from Cliente as cte Where cte.EmpresaID=?").SetInt32(0, tnEmpresaID).UniqueResult()
+        Return lnCantidad
     End Function
 
     ''' <summary>Valida si ya existe un cliente con el mismo eMail registrado</summary>
     Public Function ValidaEmail(ByVal tcEmail As String) As Integer
         Dim currentSession As NHibernate.ISession = NHSessionManager.Instance.GetSession(False) 'begin the session on the database
-        Dim toLs As Integer = currentSession.CreateQuery("Select Count(cte.ClienteID) from Cliente as cte where cte.eMail=?").SetString(0, tcEmail).UniqueResult()
-        Return toLs
+        Dim lnCantidad As Integer = currentSession.CreateQuery("Select Count(cte.ClienteID) from Cliente as cte where cte.eMail=?").SetString(0, tcEmail).UniqueResult()
+        Return lnCantidad
     End Function
 #End Region
 

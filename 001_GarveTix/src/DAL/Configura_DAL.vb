@@ -259,7 +259,7 @@ Public Class Configura_DAL
 
         Dim lISF As IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly()
         ' The existence check lets a missing file return "" rather than fail on FileMode.Open.
-        laFilenames = lISF.GetFileNames(ISOLATED_STORAGE_APP_PREFIX & tcNombre & ".txt")
+        laFilenames = lISF.GetFileNames(lcFilename)
         If laFilenames.Count > 0 Then
             Dim lISFS As IsolatedStorageFileStream = New IsolatedStorageFileStream(lcFilename, FileMode.Open, lISF)
             Dim lSR As StreamReader = New StreamReader(lISFS)
@@ -350,7 +350,7 @@ Public Class Configura_DAL
         Dim lcFilename As String = ISOLATED_STORAGE_APP_PREFIX & tcNombre & ".txt"
 
         Dim lISF As IsolatedStorageFile = IsolatedStorageFile.GetMachineStoreForAssembly()
-        laFilenames = lISF.GetFileNames(ISOLATED_STORAGE_APP_PREFIX & tcNombre & ".txt")
+        laFilenames = lISF.GetFileNames(lcFilename)
         If laFilenames.Count > 0 Then
             Dim lnCount As Integer
             Dim lISFS As IsolatedStorageFileStream = New IsolatedStorageFileStream(lcFilename, FileMode.Open, lISF)

@@ -24,11 +24,10 @@ Public Class FacturaDetAduanera_DAL
         Return coll
     End Function
     Public Function DeleteByID(ByVal tnEmpresaID As Integer, ByVal tcSerie As String, ByVal tnFolio As Decimal) As Boolean
-        Dim Nada As Object
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
         ' There is no Renglon filter, so this removes the customs records of every line of the
         ' invoice, not just one line. It uses native SQL and always returns True.
-        Nada = oSession.CreateSQLQuery("Delete from facturadetaduanera Where EmpresaID=? and Serie=? and Folio=?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).ExecuteUpdate()
+        oSession.CreateSQLQuery("Delete from facturadetaduanera Where EmpresaID=? and Serie=? and Folio=?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).ExecuteUpdate()
         Return True
     End Function
     Public Function DeleteByEmpresa(ByVal tnEmpresaID As Integer) As Boolean

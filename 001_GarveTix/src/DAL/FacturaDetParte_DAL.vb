@@ -55,10 +55,9 @@ Namespace DAL
         ''' </summary>
         Public Function DeleteByID(ByVal tnEmpresaID As Integer, ByVal tcSerie As String, ByVal tnFolio As Decimal) As Boolean
 
-            Dim loResult As Object
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            loResult = session.CreateSQLQuery("Delete from facturadetparte Where EmpresaID=? and Serie=? and Folio=?") _
+            session.CreateSQLQuery("Delete from facturadetparte Where EmpresaID=? and Serie=? and Folio=?") _
                         .SetInt32(0, tnEmpresaID) _
                         .SetString(1, tcSerie) _
                         .SetDecimal(2, tnFolio) _
@@ -73,10 +72,9 @@ Namespace DAL
         ''' </summary>
         Public Function DeleteByEmpresa(ByVal tnEmpresaID As Integer) As Boolean
 
-            Dim loResult As Object
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            loResult = session.CreateSQLQuery("delete from facturadetparte where EmpresaID=?") _
+            session.CreateSQLQuery("delete from facturadetparte where EmpresaID=?") _
                         .SetInt32(0, tnEmpresaID) _
                         .ExecuteUpdate()
             Return True

@@ -78,11 +78,10 @@ Public Class FacturaDet_DAL
         End Using
     End Function
     Public Function DeleteByID(ByVal tnEmpresaID As Integer, ByVal tcSerie As String, ByVal tnFolio As Decimal) As Boolean
-        Dim Nada As Object
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
         ' Deletes every line of the invoice with native SQL, outside session cascades. It always
         ' returns True.
-        Nada = oSession.CreateSQLQuery("Delete from facturadet Where EmpresaID=? and Serie=? and Folio=?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).ExecuteUpdate()
+        oSession.CreateSQLQuery("Delete from facturadet Where EmpresaID=? and Serie=? and Folio=?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).ExecuteUpdate()
         Return True
     End Function
     Public Function GetLastID(ByVal tnFacturaID As Integer) As Integer

@@ -150,15 +150,15 @@ Public Class Factura_DAL
     ''' next of 7 is 7.
     ''' </summary>
     Public Function GetNextByEmpresaID(ByVal tnEmpresaID As Integer, ByVal tcSerie As String, ByVal tnFolio As Decimal) As Factura
-        Dim nMaximo As Decimal
+        Dim nMinimo As Decimal
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
-        nMaximo = oSession.CreateQuery("Select MIN(f.Folio) from Factura as f Where f.EmpresaID=? and f.Serie=? and f.Folio>?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).UniqueResult
+        nMinimo = oSession.CreateQuery("Select MIN(f.Folio) from Factura as f Where f.EmpresaID=? and f.Serie=? and f.Folio>?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, tnFolio).UniqueResult
         ' 0 stands for "no later folio"; without this fallback the lookup would search for folio
         ' 0.
-        If nMaximo = 0 Then
-            nMaximo = tnFolio
+        If nMinimo = 0 Then
+            nMinimo = tnFolio
         End If
-        Return oSession.CreateQuery("from Factura Where EmpresaID=? and Serie=? and Folio=?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, nMaximo).UniqueResult(Of Factura)()
+        Return oSession.CreateQuery("from Factura Where EmpresaID=? and Serie=? and Folio=?").SetInt32(0, tnEmpresaID).SetString(1, tcSerie).SetDecimal(2, nMinimo).UniqueResult(Of Factura)()
     End Function
     ''' <summary>
     ''' Mirror of GetNextByEmpresaID. Example: folios 5, 6, 7: previous of 6 is 5 and previous of 5
@@ -193,11 +193,11 @@ Public Class Factura_DAL
             SetInt32(0, tnEmpresaID).SetInt32(1, tnSucursalID).UniqueResult
         Return nCant
     End Function
-    Public Function GetCountFacturasByCliente(ByVal tnEmpresaID As Integer, ByVal tnClientelID As Integer) As Integer
+    Public Function GetCountFacturasByCliente(ByVal tnEmpresaID As Integer, ByVal tnClienteID As Integer) As Integer
         Dim nCant As Integer
         Dim oSession As ISession = NHSessionManager.Instance.GetSession(False)
         nCant = oSession.CreateQuery("Select Count(fac.Folio) from Factura as fac Where fac.EmpresaID=? and fac.ClienteID=?").
-            SetInt32(0, tnEmpresaID).SetInt32(1, tnClientelID).UniqueResult
+            SetInt32(0, tnEmpresaID).SetInt32(1, tnClienteID).UniqueResult
         Return nCant
     End Function
     Public Function GetCountFacturasByMetodoPago(ByVal tnEmpresaID As Integer, ByVal tnMetodoID As Integer) As Integer

@@ -38,7 +38,6 @@ Namespace DAL
 
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            ' Testing
             myFolios = session.CreateQuery("from Folios Where EmpresaID=? and Serie=? and FolioInicial=?") _
                                .SetInt32(0, tnEmpresaID) _
                                .SetString(1, tcSerie) _
@@ -50,16 +49,15 @@ Namespace DAL
 
         Public Function GetByEmpresa(ByVal tnEmpresaID As Integer) As List(Of Folios)
 
-            Dim myFolioss As List(Of Folios)
+            Dim myFoliosColl As List(Of Folios)
 
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            ' Testing
-            myFolioss = session.CreateQuery("from Folios where EmpresaID=? Order By Serie,FolioInicial") _
+            myFoliosColl = session.CreateQuery("from Folios where EmpresaID=? Order By Serie,FolioInicial") _
                                .SetInt32(0, tnEmpresaID) _
                                .List(Of Folios)()
 
-            Return myFolioss
+            Return myFoliosColl
         End Function
 
         ''' <summary>
@@ -68,31 +66,29 @@ Namespace DAL
         ''' </summary>
         Public Function getActiveByEmpresa(ByVal tnEmpresaID As Integer) As List(Of Folios)
 
-            Dim myFolioss As List(Of Folios)
+            Dim myFoliosColl As List(Of Folios)
 
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            ' Testing
-            myFolioss = session.CreateQuery("from Folios where EmpresaID=? and nStatus>0 and SiguienteFolio<=FolioFinal Order By Serie,FolioInicial") _
+            myFoliosColl = session.CreateQuery("from Folios where EmpresaID=? and nStatus>0 and SiguienteFolio<=FolioFinal Order By Serie,FolioInicial") _
                                .SetInt32(0, tnEmpresaID) _
                                .List(Of Folios)()
 
-            Return myFolioss
+            Return myFoliosColl
         End Function
 
         Public Function getActiveByEmpresaYModalidad(ByVal tnEmpresaID As Integer, ByVal tnModalidadComprobante As Byte) As List(Of Folios)
 
-            Dim myFolioss As List(Of Folios)
+            Dim myFoliosColl As List(Of Folios)
 
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            ' Testing
-            myFolioss = session.CreateQuery("from Folios where EmpresaID=? and ModalidadComprobante=? and nStatus>0 and SiguienteFolio<=FolioFinal Order By Serie,FolioInicial") _
+            myFoliosColl = session.CreateQuery("from Folios where EmpresaID=? and ModalidadComprobante=? and nStatus>0 and SiguienteFolio<=FolioFinal Order By Serie,FolioInicial") _
                                .SetInt32(0, tnEmpresaID) _
                                .SetByte(1, tnModalidadComprobante) _
                                .List(Of Folios)()
 
-            Return myFolioss
+            Return myFoliosColl
         End Function
 
         Public Function GetBySerie(ByVal tnEmpresaID As Integer, ByVal tcSerie As String) As List(Of Folios)
@@ -101,7 +97,6 @@ Namespace DAL
 
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            ' Testing
             myFoliosColl = session.CreateQuery("from Folios where EmpresaID=? and Serie=? Order By FolioInicial") _
                                .SetInt32(0, tnEmpresaID) _
                                .SetString(1, tcSerie) _
@@ -150,8 +145,6 @@ Namespace DAL
             Dim llResultado As Boolean = False
             Dim loFactura_DAL As Factura_DAL
 
-            Dim session As ISession = NHSessionManager.Instance.GetSession(False)
-
             loFactura_DAL = New Factura_DAL
 
             tnCantDescobijados = loFactura_DAL.GetCantFoliosInRango(tnEmpresaID, tcAntSerie, tnFolioInicial, tnFolioFinal)
@@ -175,8 +168,6 @@ Namespace DAL
 
             Dim llResultado As Boolean = False
             Dim loFactura_DAL As Factura_DAL
-
-            Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
             loFactura_DAL = New Factura_DAL
 
@@ -204,8 +195,6 @@ Namespace DAL
             Dim llResultado As Boolean = False
             Dim loFactura_DAL As Factura_DAL
             Dim loFacturas As List(Of Factura)
-
-            Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
             loFactura_DAL = New Factura_DAL
 
@@ -237,7 +226,7 @@ Namespace DAL
         ''' Picks the branch's serie for the document type and assigns its next folio. On failure,
         ''' returns 0 and appends to tcError; tcSerie receives the serie used.
         ''' </summary>
-        Public Function IncrementaFolioBySucursalID(ByVal tnEmpresaID As Integer, ByVal tnSuclID As Integer, _
+        Public Function IncrementaFolioBySucursalID(ByVal tnEmpresaID As Integer, ByVal tnSucursalID As Integer, _
                                                     ByVal tnTipoDocto As eTipo_CFD, ByRef tcSerie As String, _
                                                     ByRef tnNumeroAprobacion As Decimal, ByRef tnAnoAprobacion As Short, _
                                                     ByRef tcError As String, ByRef tdFechaServer As Date, _
@@ -250,10 +239,10 @@ Namespace DAL
             lcSerie = ""
 
 
-            Dim loSucursal_BLL As New Sucursal_DAL
+            Dim loSucursal_DAL As New Sucursal_DAL
             Dim loSucursal As Sucursal
 
-            loSucursal = loSucursal_BLL.GetById(tnEmpresaID, tnSuclID)
+            loSucursal = loSucursal_DAL.GetById(tnEmpresaID, tnSucursalID)
 
             If Not loSucursal Is Nothing Then
                 Select Case tnTipoDocto
@@ -285,14 +274,14 @@ Namespace DAL
                     If loFolioColl.Count > 0 Then
                         lcSerie = loFolioColl(0).Serie
                     Else
-                        tcError = tcError & "No existen series activas para la sucursal [" & CStr(tnSuclID) & _
+                        tcError = tcError & "No existen series activas para la sucursal [" & CStr(tnSucursalID) & _
                                   "] de la empresa [" & tnEmpresaID.ToString & "]. Modalidad:[" & _
                                   tnModalidadComprobante & "]"
                         Return 0
                     End If
                 End If
             Else
-                tcError = tcError & "No existe la sucursal [" & CStr(tnSuclID) & _
+                tcError = tcError & "No existe la sucursal [" & CStr(tnSucursalID) & _
                           "] de la empresa [" & tnEmpresaID.ToString & "]"
                 Return 0
             End If
@@ -315,7 +304,6 @@ Namespace DAL
             Dim lnFolio As Decimal
             Dim loFolios As List(Of Folios)
             Dim lnFolioID As Decimal
-            Dim lnRegistros As Integer
             Dim lcDBServerType As String
             Dim loFechaServer As Object
 
@@ -359,7 +347,7 @@ Namespace DAL
 
                     ' The database increments its current value, not the value read above, inside
                     ' the same transaction.
-                    lnRegistros = session.CreateSQLQuery("Update folios Set SiguienteFolio=SiguienteFolio+1 where EmpresaID=? and Serie=? and FolioInicial=?") _
+                    session.CreateSQLQuery("Update folios Set SiguienteFolio=SiguienteFolio+1 where EmpresaID=? and Serie=? and FolioInicial=?") _
                         .SetInt32(0, tnEmpresaID) _
                         .SetString(1, tcSerie) _
                         .SetDecimal(2, lnFolioID) _
@@ -474,7 +462,7 @@ Namespace DAL
 
         End Function
 
-        Public Function GetCountFacturasByCliente(ByVal tnEmpresaID As Integer, ByVal tnClientelID As Integer) As Integer
+        Public Function GetCountFacturasByCliente(ByVal tnEmpresaID As Integer, ByVal tnClienteID As Integer) As Integer
 
             Dim lnCantidad As Integer
 
@@ -482,7 +470,7 @@ Namespace DAL
 
             lnCantidad = session.CreateQuery("Select Count(fac.Folio) from Factura as fac Where fac.EmpresaID=? and fac.ClienteID=?") _
                         .SetInt32(0, tnEmpresaID) _
-                        .SetInt32(1, tnClientelID) _
+                        .SetInt32(1, tnClienteID) _
                         .UniqueResult()
 
             Return lnCantidad

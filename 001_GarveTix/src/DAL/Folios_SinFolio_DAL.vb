@@ -33,7 +33,6 @@ Namespace DAL
 
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            ' Testing
             myFolios_SinFolio = session.CreateQuery("from Folios_SinFolio Where EmpresaID=? and Serie=? and FolioInicial=?") _
                                .SetInt32(0, tnEmpresaID) _
                                .SetString(1, tcSerie) _
@@ -49,7 +48,6 @@ Namespace DAL
 
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            ' Testing
             myFolios_SinFolios = session.CreateQuery("from Folios_SinFolio where EmpresaID=? Order By Serie,FolioInicial") _
                                .SetInt32(0, tnEmpresaID) _
                                .List(Of Folios_SinFolio)()
@@ -63,7 +61,6 @@ Namespace DAL
 
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            ' Testing
             myFolios_SinFolios = session.CreateQuery("from Folios_SinFolio where EmpresaID=? and Serie=? Order By FolioInicial") _
                                .SetInt32(0, tnEmpresaID) _
                                .SetString(1, tcSerie) _

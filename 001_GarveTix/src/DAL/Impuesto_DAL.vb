@@ -16,16 +16,15 @@ Namespace DAL
         ''' <summary>
         ''' Returns Nothing when no tax matches the company, branch and ID.
         ''' </summary>
-        Public Function GetById(ByVal tnEmpresaID As Integer, ByVal tnSucuralID As Integer, ByVal tnId As Integer) As Impuesto
+        Public Function GetById(ByVal tnEmpresaID As Integer, ByVal tnSucursalID As Integer, ByVal tnId As Integer) As Impuesto
 
             Dim loImpuesto As Impuesto
 
             Dim session As ISession = NHSessionManager.Instance.GetSession(False)
 
-            ' Testing
             loImpuesto = CType(session.CreateQuery("from Impuesto where EmpresaID=? and SucursalID=? and ImpuestoID=?") _
                             .SetInt32(0, tnEmpresaID) _
-                            .SetInt32(1, tnSucuralID) _
+                            .SetInt32(1, tnSucursalID) _
                             .SetInt32(2, tnId) _
                             .UniqueResult(), Impuesto)
 

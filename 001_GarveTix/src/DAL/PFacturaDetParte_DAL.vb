@@ -43,7 +43,7 @@ Public Class PFacturaDetParte_DAL
         Dim session = NHSessionManager.Instance.GetSession(False)
 
         Try
-            Dim resultado = session.CreateSQLQuery("Delete from pfacturadetparte Where EmpresaID=? and SucursalID=? and Folio=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnSucursalID).SetDecimal(2, tnFolio).ExecuteUpdate()
+            session.CreateSQLQuery("Delete from pfacturadetparte Where EmpresaID=? and SucursalID=? and Folio=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnSucursalID).SetDecimal(2, tnFolio).ExecuteUpdate()
         Catch ex As Exception
             Return False
         End Try

@@ -92,14 +92,11 @@ Public Class PFactura_DAL
         Return nRetVal
     End Function
 
-    ''' <summary>
-    ''' tnClientelID is matched against ClienteID.
-    ''' </summary>
-    Public Function GetCountPFacturasByCliente(ByVal tnEmpresaID As Integer, ByVal tnClientelID As Integer) As Integer
+    Public Function GetCountPFacturasByCliente(ByVal tnEmpresaID As Integer, ByVal tnClienteID As Integer) As Integer
         Dim sesion = NHSessionManager.Instance.GetSession(False)
         Dim nRetVal As Integer
 
-        nRetVal = sesion.CreateQuery("Select Count(fac.Folio) from PFactura as fac Where fac.EmpresaID=? and fac.ClienteID=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnClientelID).UniqueResult()
+        nRetVal = sesion.CreateQuery("Select Count(fac.Folio) from PFactura as fac Where fac.EmpresaID=? and fac.ClienteID=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnClienteID).UniqueResult()
 
         Return nRetVal
     End Function

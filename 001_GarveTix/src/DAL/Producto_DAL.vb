@@ -58,13 +58,10 @@ Public Class Producto_DAL
 
     Public Function GetByDescriptionPartialMultiple(ByVal tnEmpresaID As Integer, ByVal tacBuscar() As String, ByVal tfTodasLasPalabras As Boolean) As List(Of Producto)
         Dim lcSql As String
-        Dim lo_cli As IList
+        Dim lo_prods As IList
         Dim lnI As Integer
         Dim session As ISession = NHSessionManager.Instance.GetSession(False)
         Dim lo_query As IQuery
-
-        lcSql = ""
-        lnI = 0
 
         lcSql = "from Producto pro Where pro.EmpresaID=? and ("
 
@@ -96,12 +93,12 @@ Public Class Producto_DAL
                 lo_query.SetString(lnI + 1, tacBuscar(lnI))
                 lnI += 1
             End While
-            lo_cli = lo_query.List(Of Producto)()
+            lo_prods = lo_query.List(Of Producto)()
         Else
-            lo_cli = New List(Of Producto)
+            lo_prods = New List(Of Producto)
         End If
 
-        Return lo_cli
+        Return lo_prods
     End Function
 
 End Class

@@ -7,9 +7,9 @@ Namespace DAL
 Public Class Sucursal_DAL
     Inherits DAL_Generic
 
-    Public Overloads Function GetById(ByVal tnEmpresaID As Integer, ByVal tnSucuralID As Integer) As Sucursal
+    Public Overloads Function GetById(ByVal tnEmpresaID As Integer, ByVal tnSucursalID As Integer) As Sucursal
         Dim session As ISession = NHSessionManager.Instance.GetSession(False)
-        Return session.CreateQuery("from Sucursal where EmpresaID=? and SucursalID=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnSucuralID).UniqueResult()
+        Return session.CreateQuery("from Sucursal where EmpresaID=? and SucursalID=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnSucursalID).UniqueResult()
     End Function
 
     Public Function GetAllSucursales()
@@ -56,11 +56,10 @@ Public Class Sucursal_DAL
 
     Public Function GetCalculoZonaFrontera(ByVal tnEmpresaID As Integer, ByVal tnSucursalID As Integer) As Boolean
         Dim session As ISession = NHSessionManager.Instance.GetSession(False)
-        Dim lnFrontera As Boolean
-        lnFrontera = False
+        Dim llFrontera As Boolean
 
-        lnFrontera = session.CreateQuery("Select s.IVAZonaFrontera from Sucursal s where s.EmpresaID=? and  s.SucursalID=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnSucursalID).UniqueResult()
-        Return lnFrontera
+        llFrontera = session.CreateQuery("Select s.IVAZonaFrontera from Sucursal s where s.EmpresaID=? and  s.SucursalID=?").SetInt32(0, tnEmpresaID).SetInt32(1, tnSucursalID).UniqueResult()
+        Return llFrontera
     End Function
 
 End Class
