@@ -120,28 +120,28 @@ Public Class Cliente_DAL
         If toCliente Is Nothing Then
             Throw New Exception("toCliente es nulo en DAL.RegistraDomicilioAdicional")
         End If
-        Dim tcCP1 As String = toCliente.CP
-        If tcCP1.Length < 5 Then
-            tcCP1 = ("00000" & tcCP1).Substring(tcCP1.Length, 5)
+        Dim lcCP1 As String = toCliente.CP
+        If lcCP1.Length < 5 Then
+            lcCP1 = ("00000" & lcCP1).Substring(lcCP1.Length, 5)
         End If
-        Dim tcCP2 As String = tcCP
-        If tcCP2.Length < 5 Then
-            tcCP2 = ("00000" & tcCP2).Substring(tcCP2.Length, 5)
+        Dim lcCP2 As String = tcCP
+        If lcCP2.Length < 5 Then
+            lcCP2 = ("00000" & lcCP2).Substring(lcCP2.Length, 5)
         End If
-        If toCliente.Calle.Trim.ToUpper <> tcCalle.Trim.ToUpper Or toCliente.NoExterior.Trim.ToUpper <> tcNumExt.Trim.ToUpper Or toCliente.NoInterior.Trim.ToUpper <> tcNumInt.Trim.ToUpper Or toCliente.Colonia.Trim.ToUpper <> tcColonia.Trim.ToUpper Or toCliente.Localidad.Trim.ToUpper <> tcLocalidad.Trim.ToUpper Or toCliente.Municipio.Trim.ToUpper <> tcMunicipio.Trim.ToUpper Or toCliente.Estado.Trim.ToUpper <> tcEstado.Trim.ToUpper Or toCliente.Pais.Trim.ToUpper <> tcPais.Trim.ToUpper Or tcCP1.Trim.ToUpper <> tcCP2.Trim.ToUpper Then
+        If toCliente.Calle.Trim.ToUpper <> tcCalle.Trim.ToUpper Or toCliente.NoExterior.Trim.ToUpper <> tcNumExt.Trim.ToUpper Or toCliente.NoInterior.Trim.ToUpper <> tcNumInt.Trim.ToUpper Or toCliente.Colonia.Trim.ToUpper <> tcColonia.Trim.ToUpper Or toCliente.Localidad.Trim.ToUpper <> tcLocalidad.Trim.ToUpper Or toCliente.Municipio.Trim.ToUpper <> tcMunicipio.Trim.ToUpper Or toCliente.Estado.Trim.ToUpper <> tcEstado.Trim.ToUpper Or toCliente.Pais.Trim.ToUpper <> tcPais.Trim.ToUpper Or lcCP1.Trim.ToUpper <> lcCP2.Trim.ToUpper Then
             'Checar si el domicilio existe en clientedom
             Dim toDom As New DAL.ClienteDom_DAL
             Dim toLs As List(Of BOs.ClienteDom) = toDom.GetByCliente(toCliente.EmpresaID, toCliente.ClienteID)
-            For Each loDddom As BOs.ClienteDom In toLs
-                tcCP1 = loDddom.CP
-                If tcCP1.Length < 5 Then
-                    tcCP1 = ("00000" & tcCP1).Substring(tcCP1.Length, 5)
+            For Each loClienteDom As BOs.ClienteDom In toLs
+                lcCP1 = loClienteDom.CP
+                If lcCP1.Length < 5 Then
+                    lcCP1 = ("00000" & lcCP1).Substring(lcCP1.Length, 5)
                 End If
-                If loDddom.Calle.Trim.ToUpper = tcCalle.Trim.ToUpper And loDddom.NoExterior.Trim.ToUpper = tcNumExt.Trim.ToUpper And loDddom.NoInterior.Trim.ToUpper = tcNumInt.Trim.ToUpper And loDddom.Colonia.Trim.ToUpper = tcColonia.Trim.ToUpper And loDddom.Localidad.Trim.ToUpper = tcLocalidad.Trim.ToUpper And loDddom.Municipio.Trim.ToUpper = tcMunicipio.Trim.ToUpper And loDddom.Estado.Trim.ToUpper = tcEstado.Trim.ToUpper And loDddom.Pais.Trim.ToUpper = tcPais.Trim.ToUpper And tcCP1.Trim.ToUpper = tcCP2.Trim.ToUpper Then
-                    tnDomID = loDddom.DomicilioID
+                If loClienteDom.Calle.Trim.ToUpper = tcCalle.Trim.ToUpper And loClienteDom.NoExterior.Trim.ToUpper = tcNumExt.Trim.ToUpper And loClienteDom.NoInterior.Trim.ToUpper = tcNumInt.Trim.ToUpper And loClienteDom.Colonia.Trim.ToUpper = tcColonia.Trim.ToUpper And loClienteDom.Localidad.Trim.ToUpper = tcLocalidad.Trim.ToUpper And loClienteDom.Municipio.Trim.ToUpper = tcMunicipio.Trim.ToUpper And loClienteDom.Estado.Trim.ToUpper = tcEstado.Trim.ToUpper And loClienteDom.Pais.Trim.ToUpper = tcPais.Trim.ToUpper And lcCP1.Trim.ToUpper = lcCP2.Trim.ToUpper Then
+                    tnDomID = loClienteDom.DomicilioID
                     Exit For
                 End If
-            Next loDddom
+            Next loClienteDom
         Else
             tnDomID = 0
         End If

@@ -10,7 +10,6 @@ Public Class DAL_Generic
     Public Function GetAll(Of T)() As System.Collections.Generic.IList(Of T)
         Dim ls_table_name() As String
         Dim session As ISession = NHSessionManager.Instance.GetSession
-        Dim list As IList(Of T) = Nothing
 
         ' The entity name is taken from the type name after its last dot, so
         ' "GarveTix.BOs.Empresa" gives "from Empresa". The mapped entity name must equal the
