@@ -82,19 +82,19 @@ Public Class CFDIs
     ''' </summary>
     Public Shared Function GeneraCadenaOriginal(ByVal tcXML As String) As String
         Dim lcCadena As String = ""
-        Dim lcRom As String = My.Application.Info.DirectoryPath & "\Schemas\CadenaOriginal\"
-        Dim lcCotalFile As String = ""
+        Dim lcDirectorioXSLT As String = My.Application.Info.DirectoryPath & "\Schemas\CadenaOriginal\"
+        Dim lcDirectorioOriginal As String = ""
         Dim loTrans As New XslCompiledTransform
         Dim loXmlReader As XmlReader
         Dim loXmlDoc As XmlDocument
-        Dim loXTReaderR As TextReader
+        Dim loXTReaderR As TextReader = Nothing
 
         ' Create the Stream for writing the File
         Dim loMStream As New MemoryStream()
 
         'Se cambia el directorio default al de los archivos XSLT
-        lcCotalFile = My.Computer.FileSystem.CurrentDirectory
-        My.Computer.FileSystem.CurrentDirectory = lcRom
+        lcDirectorioOriginal = My.Computer.FileSystem.CurrentDirectory
+        My.Computer.FileSystem.CurrentDirectory = lcDirectorioXSLT
         Try
 
         loXTReaderR = New StreamReader("cadenaoriginal_3_0.xslt")
@@ -107,7 +107,7 @@ Public Class CFDIs
         loTrans.Transform(loXmlDoc, Nothing, loMStream)
 
         ' Read Stream and create a byte Array
-        Dim lnStreamLen As Integer = CType(loMStream.Length - 1, Integer) + 1
+        Dim lnStreamLen As Integer = CInt(loMStream.Length)
         Dim laRet(lnStreamLen - 1) As Byte
         Dim Utf8Conv As New UTF8Encoding
 
@@ -130,7 +130,7 @@ Public Class CFDIs
         ' Also after an error: the XSLT file is closed and the directory restored.
         If Not loXTReaderR Is Nothing Then loXTReaderR.Close()
         'Se regresa el directorio default a su ubicación original
-        My.Computer.FileSystem.CurrentDirectory = lcCotalFile
+        My.Computer.FileSystem.CurrentDirectory = lcDirectorioOriginal
         End Try
 
         Return lcCadena
@@ -150,19 +150,19 @@ Public Class CFDIs
         ' Same steps as GeneraCadenaOriginal, but with cadenaoriginal_TFD_1_0.xslt. Changes to
         ' reading or trimming should be made in both.
         Dim lcCadena As String = ""
-        Dim lcRom As String = My.Application.Info.DirectoryPath & "\Schemas\CadenaOriginal\"
-        Dim lcCotalFile As String = ""
+        Dim lcDirectorioXSLT As String = My.Application.Info.DirectoryPath & "\Schemas\CadenaOriginal\"
+        Dim lcDirectorioOriginal As String = ""
         Dim loTrans As New XslCompiledTransform
         Dim loXmlReader As XmlReader
         Dim loXmlDoc As XmlDocument
-        Dim loXTReaderR As TextReader
+        Dim loXTReaderR As TextReader = Nothing
 
         ' Create the Stream for writing the File
         Dim loMStream As New MemoryStream()
 
         'Se cambia el directorio default al de los archivos XSLT
-        lcCotalFile = My.Computer.FileSystem.CurrentDirectory
-        My.Computer.FileSystem.CurrentDirectory = lcRom
+        lcDirectorioOriginal = My.Computer.FileSystem.CurrentDirectory
+        My.Computer.FileSystem.CurrentDirectory = lcDirectorioXSLT
         Try
 
         loXTReaderR = New StreamReader("cadenaoriginal_TFD_1_0.xslt")
@@ -175,7 +175,7 @@ Public Class CFDIs
         loTrans.Transform(loXmlDoc, Nothing, loMStream)
 
         ' Read Stream and create a byte Array
-        Dim lnStreamLen As Integer = CType(loMStream.Length - 1, Integer) + 1
+        Dim lnStreamLen As Integer = CInt(loMStream.Length)
         Dim laRet(lnStreamLen - 1) As Byte
         Dim Utf8Conv As New UTF8Encoding
 
@@ -196,7 +196,7 @@ Public Class CFDIs
         ' Also after an error: the XSLT file is closed and the directory restored.
         If Not loXTReaderR Is Nothing Then loXTReaderR.Close()
         'Se regresa el directorio default a su ubicación original
-        My.Computer.FileSystem.CurrentDirectory = lcCotalFile
+        My.Computer.FileSystem.CurrentDirectory = lcDirectorioOriginal
         End Try
 
         Return lcCadena
@@ -227,8 +227,8 @@ Public Class CFDIs
         End If
 
         '2) Se procede a tomar el archivo XML y la cadena original para generar el sello
-        Dim ldTmp As Date = toXML.DocumentElement.GetAttribute("fecha")
-        lcSello = GeneraSello(tcCadenaOriginal, tcRFCEmisor, tnSucursalID, lcCertificadoBase64, lcCertificadoSerie, tnCertID, tcError, ldTmp)
+        Dim ldFecha As Date = toXML.DocumentElement.GetAttribute("fecha")
+        lcSello = GeneraSello(tcCadenaOriginal, tcRFCEmisor, tnSucursalID, lcCertificadoBase64, lcCertificadoSerie, tnCertID, tcError, ldFecha)
         ' The attributes are written even when signing failed and lcSello is empty. Callers must
         ' check tcError, not the attribute values.
         toXML.DocumentElement.Attributes("sello").Value = lcSello
@@ -243,9 +243,6 @@ Public Class CFDIs
     ''' certificate are returned even if signing then fails.
     ''' </summary>
     Public Shared Function GeneraSello(ByVal tcTextoASellar As String, ByVal tcRFCEmisor As String, ByVal tnSucursalID As Integer, ByRef tcCertificadoBase64 As String, ByRef tcCertificadoSerie As String, ByRef tnCertID As Integer, ByRef tcError As String, ByVal tdFecha As Date) As String
-        Dim lcSello As String = ""
-        Dim lcCertificadoBase64 As String = ""
-        Dim lcCertificadoSerie As String = ""
         Dim loEmpDAL As New Empresa_DAL
         Dim loSucDAL As New Sucursal_DAL
         Dim loCertDAL As New Certificados_DAL
@@ -308,12 +305,9 @@ Public Class CFDIs
     ''' failure.
     ''' </summary>
     Public Shared Function GeneraSello(ByVal tcTextoASellar As String, ByRef tabPKCS8Encrypted() As Byte, ByRef tcPwd As String, ByRef tabCertif() As Byte, ByRef tcCertificadoSerie As String, ByRef tcError As String, ByVal tcAlgoritmoHash As String) As String
-        Dim lcSello As String = ""
-        Dim lcCertificadoBase64 As String = ""
-        Dim lcCertificadoSerie As String = ""
         Dim lcRet As String = ""
         Dim loPrivKey As New PrivateKey
-        Dim loCert__ As New Cert
+        Dim loCert As New Cert
         Dim loRsa As New Chilkat.Rsa
 
         If tcError Is Nothing Then
@@ -325,8 +319,8 @@ Public Class CFDIs
         loPrivKey.LoadPkcs8Encrypted(tabPKCS8Encrypted, tcPwd)
 
         'Se procede a cargar el certificado probado ante el SAT
-        loCert__.LoadFromBinary(tabCertif)
-        tcCertificadoSerie = loCert__.SerialNumber
+        loCert.LoadFromBinary(tabCertif)
+        tcCertificadoSerie = loCert.SerialNumber
         ' Chilkat reports SerialNumber as hex, two digits per byte. A serial longer than 20
         ' characters keeps only the characters at odd positions, which is the low digit of each
         ' byte. For serial bytes that are ASCII digits (0x30-0x39) this gives back the digits
@@ -378,9 +372,9 @@ Public Class CFDIs
         Dim loFoliosDal As New Folios_DAL
         Dim ldFecha As DateTime
         Dim lcSerie As String = Nothing
-        Dim lcFolio As Decimal = 0
-        Dim lnAproboID As Short = 0
         Dim lnFolio As Decimal = 0
+        Dim lnAnoAprobacion As Short = 0
+        Dim lnNumeroAprobacion As Decimal = 0
 
         ' Any serie attribute selects the series counter, even an empty one. Without it, the
         ' branch counter for the operation type is used, and that path also supplies the serie.
@@ -389,12 +383,12 @@ Public Class CFDIs
         End If
 
         If lcSerie IsNot Nothing Then
-            lcFolio = loFoliosDal.IncrementaFolioBySerie(tnEmpresaID, lcSerie, lnFolio, lnAproboID, tcErrores, ldFecha)
+            lnFolio = loFoliosDal.IncrementaFolioBySerie(tnEmpresaID, lcSerie, lnNumeroAprobacion, lnAnoAprobacion, tcErrores, ldFecha)
         Else
-            lcFolio = loFoliosDal.IncrementaFolioBySucursalID(tnEmpresaID, tnSucursalID, tnTipo_Operacion, lcSerie, lnFolio, lnAproboID, tcErrores, ldFecha, 1)
+            lnFolio = loFoliosDal.IncrementaFolioBySucursalID(tnEmpresaID, tnSucursalID, tnTipo_Operacion, lcSerie, lnNumeroAprobacion, lnAnoAprobacion, tcErrores, ldFecha, Folios_DAL.ModalidadComprobante.CFDI)
         End If
 
-        If lcFolio > 0 Then
+        If lnFolio > 0 Then
             ldFecha = ValidaFecha(tnEmpresaID, ldFecha)
             ' An empty serie removes the attribute instead of writing serie="".
             If lcSerie.Trim.Length > 0 Then
@@ -404,11 +398,11 @@ Public Class CFDIs
             End If
             ' A whole number with at least one digit and no separators: 1234 becomes "1234" and 0
             ' becomes "0".
-            toXML.DocumentElement.SetAttribute("folio", lcFolio.ToString("###################0"))
+            toXML.DocumentElement.SetAttribute("folio", lnFolio.ToString("###################0"))
             ' ':' in a custom format is the culture's time separator, so the schema's dateTime
             ' form relies on a culture that uses ':'.
             toXML.DocumentElement.SetAttribute("fecha", ldFecha.ToString("yyyy-MM-ddTHH:mm:ss"))
-            Return lcFolio
+            Return lnFolio
         End If
 
         Return 0
@@ -470,7 +464,6 @@ Public Class CFDIs
                 ' The Hour < 23 guard keeps the result on the same day: 22:59:59 becomes 23:00:02,
                 ' while any time from 23:00 on is left unshifted.
                 If tdFecha.Hour < 23 Then
-                    Dim loRnd As New Random
                     tdFecha = tdFecha.AddSeconds(3)
                 End If
             End If
@@ -492,9 +485,9 @@ Public Class CFDIs
     ''' </summary>
     Public Shared Function doImportaArchivoSolicitud(ByVal tcNombreArchivo As String, ByRef tcCampoLibre() As String, ByRef toKeyValuePairs As System.Collections.Specialized.NameValueCollection, ByRef toConceptosExtendidos As List(Of ComprobanteConceptoExt_cfdv3), ByRef tcErrores As String, ByRef toReader As StreamReader, ByRef tcLineToProcess As String, ByRef tfSimplificado As Boolean) As XmlDocument
         Dim Loxmldoc As XmlDocument = New XmlDocument
-        Dim lnTasasIVA_Desglose() As Decimal = New Decimal() {}
-        Dim lnTasasiVA() As Decimal = New Decimal() {}
-        Dim lnIVA() As Decimal = New Decimal() {}
+        Dim lnImportesIVA() As Decimal = New Decimal() {}
+        Dim lnTasasIVA() As Decimal = New Decimal() {}
+        Dim lnBasesIVA() As Decimal = New Decimal() {}
         Dim lnTasaIEPS() As Decimal = New Decimal() {}
         Dim lnIEPS() As Decimal = New Decimal() {}
         Dim lbFacEnCero As Boolean
@@ -516,7 +509,7 @@ Public Class CFDIs
         Try
             Dim lcActualLine As String = ""
             Dim laVals() As String = Nothing
-            Dim loErrores As New ArrayList
+            Dim loLineas As New ArrayList
             Dim lcTipoArchivoSol As String
 
             ' The configured default encoding is overridden by a _DOS.TXT, _WIN.TXT or _UTF8.TXT
@@ -560,7 +553,7 @@ Public Class CFDIs
                 If tcLineToProcess.Substring(0, 3) = "EF|" OrElse tcLineToProcess.Substring(0, 4) = "EFS|" OrElse tcLineToProcess.Substring(0, 3) = "CA|" Then
                     lbLeerEncabezado = True
                 End If
-                loErrores.Add(tcLineToProcess)
+                loLineas.Add(tcLineToProcess)
             End If
 
             tcLineToProcess = Nothing
@@ -594,10 +587,10 @@ Public Class CFDIs
                         Exit Do
                     Else
                         lbLeerEncabezado = True
-                        loErrores.Add(lcActualLine)
+                        loLineas.Add(lcActualLine)
                     End If
                 Else
-                    loErrores.Add(lcActualLine)
+                    loLineas.Add(lcActualLine)
                 End If
             Loop While Not lcActualLine Is Nothing
 
@@ -610,11 +603,11 @@ Public Class CFDIs
             End If
 
             laVals = Nothing
-            If loErrores.Count > 0 Then
+            If loLineas.Count > 0 Then
                 Dim loComprobante As New Comprobante
                 Dim lcRFCEmisor As String = ""
                 Dim lnSucursalID As Integer = 0
-                Dim lnSubTotal As Decimal = 0, lnTovaDescuento As Decimal = 0, lnIVATrasladado As Decimal = 0
+                Dim lnSubTotal As Decimal = 0, lnTotalDescuento As Decimal = 0, lnIVATrasladado As Decimal = 0
                 Dim lnIEPSTrasladado As Decimal = 0, lnTotalImpuestosRetenidos As Decimal = 0, lnTotal As Decimal = 0
                 Dim lnISR As Decimal = 0
                 Dim lnImporteDescontado As Decimal = 0
@@ -627,9 +620,7 @@ Public Class CFDIs
                 Dim lbAcumulable As Boolean = False
                 Dim lcTipoRegistro As String = ""
                 Dim laPartidas() As Object = {}
-                Dim lnSaltarRegistro As Integer = 0
                 Dim lnIVATrasladadoPartidas As Decimal = 0, lnIEPSTrasladadoPartidas As Decimal = 0
-                Dim lnImporteFactSinAcumulables As Decimal = 0
                 Dim lnImporteIVA As Decimal = 0
                 Dim lnTasaIVAPartida As Decimal = 0
                 Dim lnImporteIEPS As Decimal = 0
@@ -639,7 +630,7 @@ Public Class CFDIs
                 Dim lcRegistroAnterior As String = ""
                 Dim ldTipoCambio As Decimal = 1
 
-                For Each lcLinea As String In loErrores
+                For Each lcLinea As String In loLineas
                     lcActualLine = lcLinea
                     s_lnLineNumber += 1
 
@@ -650,7 +641,6 @@ Public Class CFDIs
                     Select Case lcTipoRegistro
                         Case "EF"
                             lcTipoEncabezado = "EF"
-                            lnSaltarRegistro += 1
                             If toKeyValuePairs Is Nothing Then toKeyValuePairs = New System.Collections.Specialized.NameValueCollection
                             ' Fewer than 29 fields stops the invoice. Fields 25 to 29 are not
                             ' read, and 30 on are free fields.
@@ -767,10 +757,10 @@ Public Class CFDIs
 
                             If laVals(11).Length > 0 Then
                                 ' The header discount is taken here. Later additions to
-                                ' lnTovaDescuento from non-acumulable lines do not change
+                                ' lnTotalDescuento from non-acumulable lines do not change
                                 ' loComprobante.descuento.
-                                Decimal.TryParse(laVals(11), lnTovaDescuento)
-                                loComprobante.descuento = lnTovaDescuento
+                                Decimal.TryParse(laVals(11), lnTotalDescuento)
+                                loComprobante.descuento = lnTotalDescuento
                                 If loComprobante.descuento < 0 Then
                                     tcErrores &= "El campo 'Descuento' es negativo en el registro EF (Encabezado de Factura). Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 End If
@@ -977,7 +967,6 @@ Public Class CFDIs
                         ' rejected even when zero invoices are allowed.
                         Case "EFS"
                             lcTipoEncabezado = "EFS"
-                            lnSaltarRegistro += 1
                             tfSimplificado = True
                             If toKeyValuePairs Is Nothing Then toKeyValuePairs = New System.Collections.Specialized.NameValueCollection
 
@@ -1069,8 +1058,8 @@ Public Class CFDIs
                             End If
 
                             If laVals(7).Length > 0 Then
-                                Decimal.TryParse(laVals(7), lnTovaDescuento)
-                                loComprobante.descuento = lnTovaDescuento
+                                Decimal.TryParse(laVals(7), lnTotalDescuento)
+                                loComprobante.descuento = lnTotalDescuento
                                 If loComprobante.descuento < 0 Then
                                     tcErrores &= "El campo 'Descuento' es negativo en el registro EFS (Encabezado de Factura). Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 End If
@@ -1230,7 +1219,6 @@ Public Class CFDIs
                         ' RE and RES share a layout of 13 fields. Only the RFC and the country are
                         ' required, and a later RE replaces an earlier one.
                         Case "RE", "RES"
-                            lnSaltarRegistro += 1
                             If laVals.Length < 13 Then
                                 tcErrores &= "El registro RE está incompleto. Le faltan campos. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 Return Loxmldoc
@@ -1283,7 +1271,6 @@ Public Class CFDIs
                         ' A detail line needs 13 fields. Partidas pending for the previous concept
                         ' are attached before this line starts a new one.
                         Case "DF"
-                            lnSaltarRegistro += 1
                             If laVals.Length < 13 Then
                                 tcErrores &= "El registro DF está incompleto. Le faltan campos. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 Return Loxmldoc
@@ -1351,7 +1338,7 @@ Public Class CFDIs
                                 Decimal.TryParse(laVals(7), lnTasaIVAPartida)
                                 ' Only rates 0, 11 and 16 pass. An unparsable rate parses as 0 and
                                 ' therefore passes.
-                                If lnTasaIVAPartida <> 0 And lnTasaIVAPartida <> 11 And lnTasaIVAPartida <> 16 Then
+                                If lnTasaIVAPartida <> 0 And lnTasaIVAPartida <> IVA_FRONTERA And lnTasaIVAPartida <> IVA_INTERIOR Then
                                     tcErrores &= "La tasa de IVA de un concepto no es valida. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 End If
 
@@ -1435,23 +1422,23 @@ Public Class CFDIs
                                     ' importe 100 with IVA 16 and 11% on importe 50 with IVA 5.5
                                     ' give rates [16, 11], bases [100, 50] and IVA [16, 5.5]. A
                                     ' fourth distinct rate is an error.
-                                    If Not lnTasasiVA.Contains(lnTasaIVAPartida) Then
-                                        ' The order of these resizes matters. lnIVA is grown from
-                                        ' the old UBound of lnTasasiVA before that array grows.
-                                        ' lnTasasIVA_Desglose is then sized to the new UBound. The
+                                    If Not lnTasasIVA.Contains(lnTasaIVAPartida) Then
+                                        ' The order of these resizes matters. lnBasesIVA is grown from
+                                        ' the old UBound of lnTasasIVA before that array grows.
+                                        ' lnImportesIVA is then sized to the new UBound. The
                                         ' three arrays stay parallel by index: rate, base sum, IVA
                                         ' sum.
-                                        ReDim Preserve lnIVA(UBound(lnTasasiVA) + 1)
-                                        ReDim Preserve lnTasasiVA(UBound(lnTasasiVA) + 1)
-                                        ReDim Preserve lnTasasIVA_Desglose(UBound(lnTasasiVA))
-                                        lnTasasiVA(UBound(lnTasasiVA)) = lnTasaIVAPartida
-                                        If lnTasasiVA.Length > 3 Then
+                                        ReDim Preserve lnBasesIVA(UBound(lnTasasIVA) + 1)
+                                        ReDim Preserve lnTasasIVA(UBound(lnTasasIVA) + 1)
+                                        ReDim Preserve lnImportesIVA(UBound(lnTasasIVA))
+                                        lnTasasIVA(UBound(lnTasasIVA)) = lnTasaIVAPartida
+                                        If lnTasasIVA.Length > 3 Then
                                             tcErrores &= "Se está manejando mas de tres tasas de IVA en el mismo comprobante en registro DF (Detalle de Factura). Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                         End If
                                     End If
 
-                                    lnIVA(Array.IndexOf(lnTasasiVA, lnTasaIVAPartida)) += loConcepto.importe
-                                    lnTasasIVA_Desglose(Array.IndexOf(lnTasasiVA, lnTasaIVAPartida)) += lnImporteIVA
+                                    lnBasesIVA(Array.IndexOf(lnTasasIVA, lnTasaIVAPartida)) += loConcepto.importe
+                                    lnImportesIVA(Array.IndexOf(lnTasasIVA, lnTasaIVAPartida)) += lnImporteIVA
                                 End If
 
                                 ' IEPS buckets are kept only for a positive rate, as parallel rate
@@ -1474,12 +1461,11 @@ Public Class CFDIs
                                         loConceptos.Add(loConcepto)
                                         lnIVATrasladadoPartidas += lnImporteIVA
                                         lnIEPSTrasladadoPartidas += lnImporteIEPS
-                                        lnImporteFactSinAcumulables += loConcepto.importe
                                     Else
-                                        ' Non-acumulable amounts go into lnTovaDescuento.
+                                        ' Non-acumulable amounts go into lnTotalDescuento.
                                         ' loComprobante.descuento was already set from the header,
                                         ' so this sum does not reach the XML.
-                                        lnTovaDescuento += loConcepto.importe
+                                        lnTotalDescuento += loConcepto.importe
                                     End If
                                     ' The extended list holds every stored concept, acumulable or
                                     ' not, with its rates, tax amounts and the sin-IVA flag.
@@ -1490,7 +1476,6 @@ Public Class CFDIs
                         ' A simplified detail line has 11 fields and no unit-value field; the unit
                         ' value is derived below.
                         Case "DFS"
-                            lnSaltarRegistro += 1
                             If laVals.Length < 11 Then
                                 tcErrores &= "El registro DFS está incompleto. Le faltan campos. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 Return Loxmldoc
@@ -1548,7 +1533,7 @@ Public Class CFDIs
                                 lbSinIVA = laVals(6).Trim = "" 'Se asume que si no se incluye asinIVA, esta definido o el IVA 0 es el default y significa que si tiene IVA
                                 lnTasaIVAPartida = 0
                                 Decimal.TryParse(laVals(6), lnTasaIVAPartida)
-                                If lnTasaIVAPartida <> 0 And lnTasaIVAPartida <> 11 And lnTasaIVAPartida <> 16 Then
+                                If lnTasaIVAPartida <> 0 And lnTasaIVAPartida <> IVA_FRONTERA And lnTasaIVAPartida <> IVA_INTERIOR Then
                                     tcErrores &= "La tasa de IVA de un concepto no es valida. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 End If
 
@@ -1612,18 +1597,18 @@ Public Class CFDIs
                                 'Consolidar IVA, se acumula el IVA trasladado según la seccion de '(Da igual a ESTA tasa:. ' si no hay una tasa igual, crea la tasa y calcula la base y el iva trasladado
                                 'Actualizar Condensadores de IVA Trasladado e IEPS
                                 If lbAcumulable Then
-                                    If Not lnTasasiVA.Contains(lnTasaIVAPartida) Then
-                                        ReDim Preserve lnIVA(UBound(lnTasasiVA) + 1)
-                                        ReDim Preserve lnTasasiVA(UBound(lnTasasiVA) + 1)
-                                        ReDim Preserve lnTasasIVA_Desglose(UBound(lnTasasiVA))
-                                        lnTasasiVA(UBound(lnTasasiVA)) = lnTasaIVAPartida
-                                        If lnTasasiVA.Length > 3 Then
+                                    If Not lnTasasIVA.Contains(lnTasaIVAPartida) Then
+                                        ReDim Preserve lnBasesIVA(UBound(lnTasasIVA) + 1)
+                                        ReDim Preserve lnTasasIVA(UBound(lnTasasIVA) + 1)
+                                        ReDim Preserve lnImportesIVA(UBound(lnTasasIVA))
+                                        lnTasasIVA(UBound(lnTasasIVA)) = lnTasaIVAPartida
+                                        If lnTasasIVA.Length > 3 Then
                                             tcErrores &= "Se está manejando mas de tres tasas de IVA en el mismo comprobante en registro DF (Detalle de Factura). Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                         End If
                                     End If
 
-                                    lnIVA(Array.IndexOf(lnTasasiVA, lnTasaIVAPartida)) += loConcepto.importe
-                                    lnTasasIVA_Desglose(Array.IndexOf(lnTasasiVA, lnTasaIVAPartida)) += lnImporteIVA
+                                    lnBasesIVA(Array.IndexOf(lnTasasIVA, lnTasaIVAPartida)) += loConcepto.importe
+                                    lnImportesIVA(Array.IndexOf(lnTasasIVA, lnTasaIVAPartida)) += lnImporteIVA
                                 End If
 
                                 If lbAcumulable AndAlso lnTasaIEPSPartida > 0 Then
@@ -1641,9 +1626,8 @@ Public Class CFDIs
                                         loConceptos.Add(loConcepto)
                                         lnIVATrasladadoPartidas += lnImporteIVA
                                         lnIEPSTrasladadoPartidas += lnImporteIEPS
-                                        lnImporteFactSinAcumulables += loConcepto.importe
                                     Else
-                                        lnTovaDescuento += loConcepto.importe
+                                        lnTotalDescuento += loConcepto.importe
                                     End If
                                     toConceptosExtendidos.Add(New ComprobanteConceptoExt_cfdv3(loConcepto, lbAcumulable, lnTasaIVAPartida, lnTasaIEPSPartida, lnImporteIVA, lnImporteIEPS, lbSinIVA))
                                 End If
@@ -1651,7 +1635,6 @@ Public Class CFDIs
                         ' A part of the current concept. It is attached when the next DF or DFS
                         ' arrives or the file section ends.
                         Case "PA"
-                            lnSaltarRegistro += 1
                             Dim loConceptoParte As New ComprobanteConceptoParte
 
                             If laVals.Length < 7 Then
@@ -1710,7 +1693,6 @@ Public Class CFDIs
                             Dim loInfAduanera As New t_InformacionAduanera
                             Dim lcPedimento As String = "", lcAduana As String = ""
                             Dim lnLen As Integer = 0
-                            lnSaltarRegistro += 1
 
                             If laVals.Length < 4 Then
                                 tcErrores &= "El registro IA está incompleto. Le faltan campos. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
@@ -1790,7 +1772,6 @@ Public Class CFDIs
                         ' Addenda records always produce an error, so a file containing one never
                         ' yields XML.
                         Case "AD"
-                            lnSaltarRegistro += 1
                             tcErrores &= "Todavia no manejamos ADDENDAs, favor de llamar a soporte tecnico de VELNOVIA DE MEXICO al 555-0100. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
 
                         ' A cancellation line holds RFC, serie, folio and an optional email. It
@@ -1802,7 +1783,6 @@ Public Class CFDIs
                             If toKeyValuePairs Is Nothing Then toKeyValuePairs = New System.Collections.Specialized.NameValueCollection
                             lcTipoEncabezado = "CA"
 
-                            lnSaltarRegistro += 1
                             If laVals.Length < 4 Then
                                 tcErrores &= "El registro CA está incompleto. Le faltan campos. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 Return Loxmldoc
@@ -1855,7 +1835,6 @@ Public Class CFDIs
                             End If
 
                         Case "FN"
-                            lnSaltarRegistro += 1
                             If laVals.Length < 2 Then
                                 tcErrores &= "El registro FN está incompleto. Le faltan campos. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
                                 Return Loxmldoc
@@ -1902,14 +1881,14 @@ Public Class CFDIs
                                 loConctp.ImporteIVA += lnDifIVAprorrat
                                 lnTempDifPRorrat += lnDifIVAprorrat
                                 lnIVATrasladadoPartidas += lnDifIVAprorrat
-                                lnTasasIVA_Desglose(Array.IndexOf(lnTasasiVA, loConctp.TasaIVA)) += lnDifIVAprorrat
+                                lnImportesIVA(Array.IndexOf(lnTasasIVA, loConctp.TasaIVA)) += lnDifIVAprorrat
                             End If
                         Next
                         ' Rounded to 6 places, away from zero, so the Traslado amounts and keys
                         ' carry at most six decimals.
                         lnIVATrasladadoPartidas = Math.Round(lnIVATrasladadoPartidas, 6, MidpointRounding.AwayFromZero)
-                        For I As Integer = 0 To lnTasasIVA_Desglose.Length - 1
-                            lnTasasIVA_Desglose(I) = Math.Round(lnTasasIVA_Desglose(I), 6, MidpointRounding.AwayFromZero)
+                        For I As Integer = 0 To lnImportesIVA.Length - 1
+                            lnImportesIVA(I) = Math.Round(lnImportesIVA(I), 6, MidpointRounding.AwayFromZero)
                         Next
                         If Math.Abs(lnDiferenciaIVA - lnTempDifPRorrat) > 0.001D Then
                             tcErrores &= "Error al intentar prorratear diferencia de IVA de partidas vs IVA de encabezado entre las partidas [" & lnIVATrasladadoPartidas.ToString("###,###,###,##0.000000") & " vs. " & lnIVATrasladado.ToString("###,###,###,##0.000000") & "]. Linea " & s_lnLineNumber.ToString() & "(" & tcNombreArchivo & ")" & vbCrLf
@@ -1970,28 +1949,28 @@ Public Class CFDIs
                     Dim loTraslado As ComprobanteImpuestosTraslado = Nothing, loTrasladoIEPS As ComprobanteImpuestosTraslado = Nothing
                     Dim laTraslados() As ComprobanteImpuestosTraslado = New ComprobanteImpuestosTraslado() {}
                     ' One Traslado per IVA rate, including rate 0 with amount 0.
-                    For lnIndexIVA As Integer = 0 To lnTasasiVA.Length - 1
+                    For lnIndexIVA As Integer = 0 To lnTasasIVA.Length - 1
                         loTraslado = New ComprobanteImpuestosTraslado
-                        loTraslado.importe = lnTasasIVA_Desglose(lnIndexIVA)
+                        loTraslado.importe = lnImportesIVA(lnIndexIVA)
                         loTraslado.impuesto = ComprobanteImpuestosTrasladoImpuesto.IVA
-                        loTraslado.tasa = lnTasasiVA(lnIndexIVA)
+                        loTraslado.tasa = lnTasasIVA(lnIndexIVA)
                         ReDim Preserve laTraslados(UBound(laTraslados) + 1)
                         laTraslados(UBound(laTraslados)) = loTraslado
 
                         ' Keys are numbered from 1, for example "Tot_IVA_TrasladadoBase1". Values
                         ' have at most six decimals and no trailing zeros, so 1234.5 becomes
                         ' "1234.5".
-                        toKeyValuePairs.Set("Tot_IVA_TrasladadoBase" & String.Format("{0:0}", lnIndexIVA + 1), String.Format("{0:#################0.######}", lnIVA(lnIndexIVA)))
+                        toKeyValuePairs.Set("Tot_IVA_TrasladadoBase" & String.Format("{0:0}", lnIndexIVA + 1), String.Format("{0:#################0.######}", lnBasesIVA(lnIndexIVA)))
 
-                        If lnTasasiVA(lnIndexIVA) = 0 Then
-                            toKeyValuePairs.Set("Tot_IVA_TrasladadoCeroBase", String.Format("{0:#################0.######}", lnIVA(lnIndexIVA)))
-                            toKeyValuePairs.Set("Tot_IVA_TrasladadoCero", String.Format("{0:#################0.######}", lnTasasIVA_Desglose(lnIndexIVA)))
-                        ElseIf lnTasasiVA(lnIndexIVA) = 11 Then
-                            toKeyValuePairs.Set("Tot_IVA_TrasladadoFronteraBase", String.Format("{0:#################0.######}", lnIVA(lnIndexIVA)))
-                            toKeyValuePairs.Set("Tot_IVA_TrasladadoFrontera", String.Format("{0:#################0.######}", lnTasasIVA_Desglose(lnIndexIVA)))
+                        If lnTasasIVA(lnIndexIVA) = 0 Then
+                            toKeyValuePairs.Set("Tot_IVA_TrasladadoCeroBase", String.Format("{0:#################0.######}", lnBasesIVA(lnIndexIVA)))
+                            toKeyValuePairs.Set("Tot_IVA_TrasladadoCero", String.Format("{0:#################0.######}", lnImportesIVA(lnIndexIVA)))
+                        ElseIf lnTasasIVA(lnIndexIVA) = IVA_FRONTERA Then
+                            toKeyValuePairs.Set("Tot_IVA_TrasladadoFronteraBase", String.Format("{0:#################0.######}", lnBasesIVA(lnIndexIVA)))
+                            toKeyValuePairs.Set("Tot_IVA_TrasladadoFrontera", String.Format("{0:#################0.######}", lnImportesIVA(lnIndexIVA)))
                         Else
-                            toKeyValuePairs.Set("Tot_IVA_TrasladadoInteriorBase", String.Format("{0:#################0.######}", lnIVA(lnIndexIVA)))
-                            toKeyValuePairs.Set("Tot_IVA_TrasladadoInterior", String.Format("{0:#################0.######}", lnTasasIVA_Desglose(lnIndexIVA)))
+                            toKeyValuePairs.Set("Tot_IVA_TrasladadoInteriorBase", String.Format("{0:#################0.######}", lnBasesIVA(lnIndexIVA)))
+                            toKeyValuePairs.Set("Tot_IVA_TrasladadoInterior", String.Format("{0:#################0.######}", lnImportesIVA(lnIndexIVA)))
                         End If
                     Next
 
@@ -2080,13 +2059,12 @@ Public Class CFDIs
     ''' the root, and reloads the text as an XmlDocument. It returns Nothing when the output holds
     ''' no '&lt;'.
     ''' </summary>
-    Public Shared Function getXmlFromCfdi(ByVal loCFDI As Cfdv3.Comprobante) As XmlDocument
+    Public Shared Function getXmlFromCfdi(ByVal toCFDI As Cfdv3.Comprobante) As XmlDocument
         Dim loXMLDoc As XmlDocument = Nothing
         Dim lnPos As Integer = 0
         Dim laBuffer() As Byte
         Dim lcXMLSinHDR As String = ""
 
-        Dim loString As New StringWriter
         Dim loMem As New MemoryStream
         ' Encoding.UTF8 writes a byte order mark before the XML. The scan below skips it.
         Dim loXmlWriter As New XmlTextWriter(loMem, Text.Encoding.UTF8)
@@ -2095,7 +2073,7 @@ Public Class CFDIs
 
         loNameSpace.Add("cfdi", "http://www.sat.gob.mx/cfd/3")
         loNameSpace.Add("xsi", "http://www.w3.org/2001/XMLSchema-instance")
-        loSerializer.Serialize(loXmlWriter, loCFDI, loNameSpace)
+        loSerializer.Serialize(loXmlWriter, toCFDI, loNameSpace)
 
         loMem = loXmlWriter.BaseStream
         loMem.Position = 0

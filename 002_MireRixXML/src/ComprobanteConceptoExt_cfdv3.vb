@@ -11,13 +11,13 @@ Public Class ComprobanteConceptoExt_cfdv3
     Public Property ImporteIEPS As Decimal
     Public Property SinIVA As Boolean
 
-    Public Sub New(ByVal toConcepto As Cfdv3.ComprobanteConcepto, ByVal tlAcumulable As Boolean, ByVal tnTasaIVA As Decimal, ByVal tnTasaIEPS As Decimal, ByVal tnImporteIVA As Decimal, ByVal tnImporteIEPS As Decimal, ByVal tlSinIVA As Boolean)
+    Public Sub New(ByVal toConcepto As Cfdv3.ComprobanteConcepto, ByVal tfAcumulable As Boolean, ByVal tnTasaIVA As Decimal, ByVal tnTasaIEPS As Decimal, ByVal tnImporteIVA As Decimal, ByVal tnImporteIEPS As Decimal, ByVal tfSinIVA As Boolean)
         ComprobanteConcepto = toConcepto
-        Acumulable = tlAcumulable
+        Acumulable = tfAcumulable
         TasaIVA = tnTasaIVA
         TasaIEPS = tnTasaIEPS
         ImporteIVA = tnImporteIVA
         ImporteIEPS = tnImporteIEPS
-        SinIVA = tlSinIVA
+        SinIVA = tfSinIVA
     End Sub
 End Class
