@@ -87,7 +87,7 @@ Public Class CFDIs
         Dim loTrans As New XslCompiledTransform
         Dim loXmlReader As XmlReader
         Dim loXmlDoc As XmlDocument
-        Dim loXTReaderR As TextReader = Nothing
+        Dim loXsltReader As TextReader = Nothing
 
         ' Create the Stream for writing the File
         Dim loMStream As New MemoryStream()
@@ -97,8 +97,8 @@ Public Class CFDIs
         My.Computer.FileSystem.CurrentDirectory = lcDirectorioXSLT
         Try
 
-        loXTReaderR = New StreamReader("cadenaoriginal_3_0.xslt")
-        loXmlReader = New XmlTextReader(loXTReaderR)
+        loXsltReader = New StreamReader("cadenaoriginal_3_0.xslt")
+        loXmlReader = New XmlTextReader(loXsltReader)
         loTrans.Load(loXmlReader)
 
         loXmlDoc = New XmlDocument
@@ -128,7 +128,7 @@ Public Class CFDIs
 
         Finally
         ' Also after an error: the XSLT file is closed and the directory restored.
-        If Not loXTReaderR Is Nothing Then loXTReaderR.Close()
+        If Not loXsltReader Is Nothing Then loXsltReader.Close()
         'Se regresa el directorio default a su ubicación original
         My.Computer.FileSystem.CurrentDirectory = lcDirectorioOriginal
         End Try
@@ -155,7 +155,7 @@ Public Class CFDIs
         Dim loTrans As New XslCompiledTransform
         Dim loXmlReader As XmlReader
         Dim loXmlDoc As XmlDocument
-        Dim loXTReaderR As TextReader = Nothing
+        Dim loXsltReader As TextReader = Nothing
 
         ' Create the Stream for writing the File
         Dim loMStream As New MemoryStream()
@@ -165,8 +165,8 @@ Public Class CFDIs
         My.Computer.FileSystem.CurrentDirectory = lcDirectorioXSLT
         Try
 
-        loXTReaderR = New StreamReader("cadenaoriginal_TFD_1_0.xslt")
-        loXmlReader = New XmlTextReader(loXTReaderR)
+        loXsltReader = New StreamReader("cadenaoriginal_TFD_1_0.xslt")
+        loXmlReader = New XmlTextReader(loXsltReader)
         loTrans.Load(loXmlReader)
 
         loXmlDoc = New XmlDocument
@@ -194,7 +194,7 @@ Public Class CFDIs
 
         Finally
         ' Also after an error: the XSLT file is closed and the directory restored.
-        If Not loXTReaderR Is Nothing Then loXTReaderR.Close()
+        If Not loXsltReader Is Nothing Then loXsltReader.Close()
         'Se regresa el directorio default a su ubicación original
         My.Computer.FileSystem.CurrentDirectory = lcDirectorioOriginal
         End Try
@@ -491,7 +491,7 @@ Public Class CFDIs
         Dim lnTasaIEPS() As Decimal = New Decimal() {}
         Dim lnIEPS() As Decimal = New Decimal() {}
         Dim lbFacEnCero As Boolean
-        Dim lbRegistroPartes As Boolean
+        Dim lbRegistroFin As Boolean
         Dim loEmpresaDal As New Empresa_DAL
         Dim loEmp As Empresa = Nothing
         Dim loSucursalDal As New Sucursal_DAL
@@ -1841,11 +1841,11 @@ Public Class CFDIs
                             Else
                                 ' After FN, blank lines are tolerated instead of being reported as
                                 ' invalid records.
-                                lbRegistroPartes = True
+                                lbRegistroFin = True
                             End If
 
                         Case Else
-                            If lbRegistroPartes And (laVals(0).Trim.Length = 0 AndAlso laVals.Length >= 1) Or laVals(0) = vbFormFeed Then
+                            If lbRegistroFin And (laVals(0).Trim.Length = 0 AndAlso laVals.Length >= 1) Or laVals(0) = vbFormFeed Then
                                 'No se hace nada
                             Else
                                 tcErrores &= "Se encontró un registro inválido [" & laVals(0) & "]. Linea " & s_lnLineNumber.ToString() & vbCrLf
