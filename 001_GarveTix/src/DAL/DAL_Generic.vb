@@ -23,19 +23,19 @@ Public Class DAL_Generic
     ''' Save and Update must not be swapped: Save is for new objects and Update for objects that
     ''' already have a row.
     ''' </summary>
-    Public Sub Save(Of T)(ByRef tnObj As T)
+    Public Sub Save(Of T)(ByRef toObj As T)
         Dim session As ISession = NHSessionManager.Instance.GetSession
-        session.Save(tnObj)
+        session.Save(toObj)
     End Sub
 
-    Public Sub Update(Of T)(ByRef tnObj As T)
+    Public Sub Update(Of T)(ByRef toObj As T)
         Dim session As ISession = NHSessionManager.Instance.GetSession
-        session.Update(tnObj)
+        session.Update(toObj)
     End Sub
 
-    Public Sub Delete(Of T)(ByRef tnObj As T)
+    Public Sub Delete(Of T)(ByRef toObj As T)
         Dim session As ISession = NHSessionManager.Instance.GetSession
-        session.Delete(tnObj)
+        session.Delete(toObj)
     End Sub
 
     Public Sub FlushSession()
